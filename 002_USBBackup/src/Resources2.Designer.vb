@@ -39,4 +39,18 @@ Friend Module Resources2
             resourceCulture = value
         End Set
     End Property
+
+    Friend ReadOnly Property AppIcon() As System.Drawing.Icon
+        Get
+            Dim obj As Object = ResourceManager.GetObject("AppIcon", resourceCulture)
+            Return CType(obj, System.Drawing.Icon)
+        End Get
+    End Property
+
+    Friend ReadOnly Property MainScreen() As System.Drawing.Bitmap
+        Get
+            Dim obj As Object = ResourceManager.GetObject("MainScreen", resourceCulture)
+            Return CType(obj, System.Drawing.Bitmap)
+        End Get
+    End Property
 End Module

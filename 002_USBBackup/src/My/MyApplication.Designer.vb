@@ -13,5 +13,9 @@ Namespace My
         Protected Overrides Sub OnCreateMainForm()
             Me.MainForm = Global.USBBackup.AutoUSBBackup
         End Sub
+
+        Protected Overrides Sub OnCreateSplashScreen()
+            Me.SplashScreen = Global.USBBackup.SplashScreen
+        End Sub
     End Class
 End Namespace

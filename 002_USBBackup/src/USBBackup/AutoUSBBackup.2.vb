@@ -19,7 +19,7 @@ Partial Public Class AutoUSBBackup
     Dim IsEvaluation As Boolean
     Dim _exitConfirmed As Boolean
 
-    Private Sub HandleCellClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
+    Private Sub HandleCellClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles USBBackupLocations.CellClick
 
         Dim CurrentSelection_Column As Integer
         Dim CurrentSelection_Row As Integer
@@ -260,7 +260,7 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub ApplyChanges(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ApplyChanges(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCalculateSizes.Click
 
         If MessageBox.Show("We suggest using select files to add existing filtered selection to help free up space." + vbNewLine + vbNewLine + "Would you like to add this path to the selected files as well?", "AutoUSBBackup", MessageBoxButtons.OKCancel) = System.Windows.Forms.DialogResult.Cancel Then
             ShowStatusMessage("Changes have not been saved", "AutoUSBBackup")
@@ -414,7 +414,7 @@ Partial Public Class AutoUSBBackup
 
     End Function
 
-    Private Sub ConfirmExit(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ConfirmExit(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click
         If MessageBox.Show("Are you sure you want to terminate the engine this will no longer perform backup events.", "Are you sure?", MessageBoxButtons.OKCancel) = System.Windows.Forms.DialogResult.Cancel Then
             _exitConfirmed = False
         Else
@@ -434,7 +434,7 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub HandleFormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub HandleFormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 
         ' An unconfirmed close still goes through ExitApplication, and the close event itself is
         ' cancelled.
@@ -447,7 +447,7 @@ Partial Public Class AutoUSBBackup
     End Sub
 
     'Enable start after trigger
-    Private Sub ToggleAutoBackup(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ToggleAutoBackup(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StartBackupAfterTrigger.Click
 
         StatusTextBox.Clear()
         If _backupEnabled = False Then
@@ -471,7 +471,7 @@ Partial Public Class AutoUSBBackup
     End Sub
 
     'Enable start with Windows
-    Private Sub ToggleStartup(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ToggleStartup(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles StartWithWindows.Click
 
         StatusTextBox.Clear()
         If _runOnStartup = False Then
@@ -521,7 +521,7 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub RunBackup(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub RunBackup(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ApplyChangesButton.Click
 
         If MessageBox.Show("Are you sure you want to save the path field and skip the manual selector for backup paths?", "Confirm change", MessageBoxButtons.OKCancel) = System.Windows.Forms.DialogResult.Cancel Then
             ShowStatusMessage("Changes have not been saved", "AutoUSBBackup")
@@ -556,7 +556,7 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub DetectUsbDrives(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DetectUsbDrives(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuDetectDrives.Click
 
         _driveRoots.Clear()
         _driveLabels.Clear()
@@ -643,7 +643,7 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub DriveSelected(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub DriveSelected(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SelectTool.SelectedIndexChanged
 
         If ScanRunning = True Then
             ScanRunning = False

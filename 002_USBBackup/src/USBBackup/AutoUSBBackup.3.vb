@@ -16,7 +16,7 @@ Partial Public Class AutoUSBBackup
 
 #Region "Navigation"
 
-    Private Sub OnNavButtonClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnNavButtonClick(ByVal sender As Object, ByVal e As EventArgs) Handles btnItemAdd.Click, btnItemRemove.Click, btnMinimize.Click, btnUninstall.Click
         Dim btn As Button = CType(sender, Button)
         Dim btnName As String = btn.Name
         ' Buttons are matched by their Name, so renaming a button in the designer makes its click
@@ -97,7 +97,7 @@ Partial Public Class AutoUSBBackup
 
 #Region "Events"
 
-    Private Sub OnGridMouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+    Private Sub OnGridMouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles dgvFileDirectory.MouseDown
         Dim hti As DataGridView.HitTestInfo
         Dim originalFont As Font
         originalFont = New Font(dgvFileDirectory.DefaultCellStyle.Font,
@@ -170,7 +170,7 @@ Partial Public Class AutoUSBBackup
         End If
     End Sub
 
-    Private Sub OnGridCellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+    Private Sub OnGridCellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles dgvFileDirectory.CellClick
         dgvFileDirectory.SelectionMode = DataGridViewSelectionMode.CellSelect
         Dim originalFont As Font
         originalFont = New Font(dgvFileDirectory.DefaultCellStyle.Font,
@@ -179,7 +179,7 @@ Partial Public Class AutoUSBBackup
         If e.ColumnIndex > -1 AndAlso e.RowIndex > -1 Then rtxFolderName.Clear()
     End Sub
 
-    Private Sub OnClearRegistryClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnClearRegistryClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuClearRegistry.Click
         ' Both prompts must be accepted; Cancel on either one returns with a status message and
         ' changes nothing.
         If MessageBox.Show(StringTable.bz(769374752), StringTable.bz(769375620), MessageBoxButtons.OKCancel) = DialogResult.Cancel Then
@@ -236,7 +236,7 @@ Partial Public Class AutoUSBBackup
         ShowStatusMessage(StringTable.bz(769375408), StringTable.bz(769364102))
     End Sub
 
-    Private Sub OnStopTimerClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnStopTimerClick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrStatusRevert.Tick
         tmrStatusRevert.Stop()
         rtxStatus.Text = String.Empty
     End Sub

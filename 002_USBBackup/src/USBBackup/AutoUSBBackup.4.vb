@@ -288,7 +288,7 @@ Partial Public Class AutoUSBBackup
     ''' Raised by WMI on a worker thread. Invoke marshals each message to the UI thread and waits
     ''' for it to be handled.
     ''' </summary>
-    Private Sub OnDriveArrived(ByVal sender As Object, ByVal e As EventArrivedEventArgs)
+    Private Sub OnDriveArrived(ByVal sender As Object, ByVal e As EventArrivedEventArgs) Handles watch.EventArrived
 
         'USB Plugged Event
         Dim postMessage As New MessageCallback(AddressOf HandleStatusMessage)

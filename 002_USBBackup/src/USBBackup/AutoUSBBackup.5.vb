@@ -188,7 +188,7 @@ Partial Public Class AutoUSBBackup
     '--------------------------------
     'TOGGLE STARTING WITH WINDOWS
     '--------------------------------
-    Private Sub ToggleAutoStart(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ToggleAutoStart(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuWindowsStartup.Click
 
         If _autoStartEnabled Then
             ' A Boolean passed to SetValue is stored as the text "False" or "True".
@@ -209,7 +209,7 @@ Partial Public Class AutoUSBBackup
     '-------------------
     'SHOW THE HELP FILE
     '-------------------
-    Private Sub ShowHelpContents(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ShowHelpContents(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuHelp.Click
         tmrShowNews.Stop()
         Help.ShowHelp(Me, Application.StartupPath & "\USBBackup.chm", HelpNavigator.TableOfContents)
     End Sub
@@ -217,7 +217,7 @@ Partial Public Class AutoUSBBackup
     '------------------------
     'RESTORE THE MAIN WINDOW
     '------------------------
-    Private Sub RestoreNormalWindow(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub RestoreNormalWindow(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TrayIcon.DoubleClick
 
         'Restore the window to its saved size
         Me.WindowState = FormWindowState.Normal
@@ -229,7 +229,7 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub ResetWindowSize(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ResetWindowSize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SystemTrayControl.DoubleClick
 
         'Restore the window to its saved size
         Me.WindowState = FormWindowState.Normal
@@ -242,7 +242,7 @@ Partial Public Class AutoUSBBackup
     '---------------------------------------------------
     'SHOW/HIDE THE TRAY ICON WHEN THE WINDOW STATE CHANGES
     '---------------------------------------------------
-    Private Sub ToggleTrayIcon(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ToggleTrayIcon(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Resize
 
         'Check if the window is visible or not
         If WindowState = System.Windows.Forms.FormWindowState.Normal Or WindowState = System.Windows.Forms.FormWindowState.Maximized Then
@@ -260,7 +260,7 @@ Partial Public Class AutoUSBBackup
     '-------------
     'CHECK THE LICENSE
     '-------------
-    Private Sub CheckLicense(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CheckLicense(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EvaluationTimer.Tick
 
         Dim Lic As CryptoLicense
         Lic = New CryptoLicense(LicenseStorageMode.ToRegistry, "Software\USBBackup\License")
@@ -397,7 +397,7 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub UpdateStatusLabel(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub UpdateStatusLabel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrShowNews.Tick
 
         ' More than 5 lines means the box already holds content, so only the cover is removed.
         If rtbStatus.Lines.Count() > 5 Then
@@ -415,7 +415,7 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub SetRegistryDefaults(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub SetRegistryDefaults(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuRegistryDefaults.Click
 
         Try
             If Registry.LocalMachine.OpenSubKey("Software\USBBackup") Is Nothing Then
@@ -429,13 +429,13 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub OnRefreshTimerTick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnRefreshTimerTick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrRefresh.Tick
         ' Stopped first so the check runs once per timer start.
         tmrRefresh.Stop()
         CheckLicense()
     End Sub
 
-    Private Sub OnRestoreRequested(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnRestoreRequested(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles QuitTimer.Tick
         ' Set before the call so the flag is already True while ExitApplication runs.
         _exitConfirmed = True
         ExitApplication()
