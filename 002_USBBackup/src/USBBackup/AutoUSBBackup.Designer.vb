@@ -95,6 +95,7 @@ Partial Class AutoUSBBackup
         '
         Me.mnuMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuFile, Me.mnuWindowsStartup, Me.mnuHelp})
         Me.mnuFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuDetectDrives, Me.mnuCalculateSizes, Me.mnuRegistryDefaults, Me.mnuClearRegistry, Me.mnuExit})
+        Me.mnuMain.Name = "mnuMain"
         Me.mnuFile.Name = "mnuFile"
         Me.mnuFile.Text = "File"
         Me.mnuDetectDrives.Name = "mnuDetectDrives"
