@@ -10,4 +10,6 @@ for t in 001_TurnOffAutoRun/tests/TurnOffAutoRun.Tests 002_USBBackup/tests/AutoU
   dir=$(dirname "$t")
   xvfb-run -a mono "$NUNIT" "$dir/bin/Debug/net48/$(basename "$t").dll" --noresult || status=1
 done
+dotnet build -nologo -v q 002_USBBackup/cs/UsbBackup.csproj
+dotnet test -nologo 002_USBBackup/cs.tests/UsbBackup.Tests.csproj || status=1
 exit $status
