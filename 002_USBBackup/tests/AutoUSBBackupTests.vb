@@ -111,6 +111,18 @@ Public Class AutoUSBBackupTests
     End Sub
 
     <Test>
+    Public Sub TheSaveAndStartButtonsLieUncoveredInTheWindow()
+        For Each target As Control In {Form.ApplyChangesButton, Form.StartBackupAfterTrigger, Form.StartWithWindows, Form.btnMinimize, Form.btnUninstall, Form.cbStartWindows}
+            Assert.IsTrue(target.Visible, target.Name)
+            Assert.IsTrue(Form.ClientRectangle.Contains(target.Bounds), target.Name)
+            For index As Integer = 0 To Form.Controls.GetChildIndex(target) - 1
+                Dim above = Form.Controls(index)
+                Assert.IsFalse(above.Visible AndAlso above.Bounds.IntersectsWith(target.Bounds), target.Name & " under " & above.Name)
+            Next
+        Next
+    End Sub
+
+    <Test>
     Public Sub BrowseSetsTheSlotPathAndCancelLeavesIt()
         Dim source = NewFolder("docs")
         Cell(8, "BackupLocation").Value = source
@@ -147,11 +159,8 @@ Public Class AutoUSBBackupTests
         Cell(9, "Enabled").Value = True
         Cell(10, "BackupLocation").Value = "D:"
         AnswerDialogs(DialogResult.OK)
-        Try
-            Run("RunBackup", Form.ApplyChangesButton, EventArgs.Empty)
-        Catch ex As ArgumentException
-            ' LoadSettings, run after the save, reads hidden registry names (see README).
-        End Try
+        Run("RunBackup", Form.ApplyChangesButton, EventArgs.Empty)
+        Assert.AreEqual(Color.LightGreen, Form.ApplyChangesButton.BackColor)
         Assert.AreEqual("Z:\docs", Saved("\Backup8", "BackupDirectory"))
         Assert.AreEqual("True", Saved("\Backup8", "BackupPercent"))
         Assert.AreEqual("7", Saved("\Backup8", "Progress"))

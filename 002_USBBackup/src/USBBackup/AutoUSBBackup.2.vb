@@ -222,7 +222,11 @@ Partial Public Class AutoUSBBackup
         Else
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\TalviDex\USBBackup", "BackupEventPath", USBBackupLocations.Rows(20).Cells("BackupLocation").Value)
         End If
-        LoadSettings()
+        Try
+            LoadSettings()
+        Catch ex As ArgumentException
+            ' As in OnFormLoad: its registry names are hidden strings (StringTable), not text here.
+        End Try
 
         If IsEvaluation Then
             EvaluationTimer.Start()

@@ -124,7 +124,7 @@ Partial Class AutoUSBBackup
         '
         Me.USBBackupLocations.Location = New System.Drawing.Point(12, 40)
         Me.USBBackupLocations.Name = "USBBackupLocations"
-        Me.USBBackupLocations.Size = New System.Drawing.Size(960, 460)
+        Me.USBBackupLocations.Size = New System.Drawing.Size(960, 428)
         '
         'dgvBackupFolders
         '
@@ -381,21 +381,21 @@ Partial Class AutoUSBBackup
         '
         'ApplyChangesButton
         '
-        Me.ApplyChangesButton.Location = New System.Drawing.Point(710, 450)
+        Me.ApplyChangesButton.Location = New System.Drawing.Point(446, 470)
         Me.ApplyChangesButton.Name = "ApplyChangesButton"
         Me.ApplyChangesButton.Size = New System.Drawing.Size(262, 28)
         Me.ApplyChangesButton.Text = "Apply Changes"
         '
         'StartBackupAfterTrigger
         '
-        Me.StartBackupAfterTrigger.Location = New System.Drawing.Point(710, 480)
+        Me.StartBackupAfterTrigger.Location = New System.Drawing.Point(710, 470)
         Me.StartBackupAfterTrigger.Name = "StartBackupAfterTrigger"
         Me.StartBackupAfterTrigger.Size = New System.Drawing.Size(130, 28)
         Me.StartBackupAfterTrigger.Text = "Auto Start Disabled"
         '
         'StartWithWindows
         '
-        Me.StartWithWindows.Location = New System.Drawing.Point(842, 480)
+        Me.StartWithWindows.Location = New System.Drawing.Point(842, 470)
         Me.StartWithWindows.Name = "StartWithWindows"
         Me.StartWithWindows.Size = New System.Drawing.Size(130, 28)
         Me.StartWithWindows.Text = "Start with windows (Disabled)"
@@ -502,7 +502,6 @@ Partial Class AutoUSBBackup
         Me.Controls.Add(Me.USBSystem_Info)
         Me.Controls.Add(Me.metroPanelEntry)
         Me.Controls.Add(Me.pnlReport)
-        Me.Controls.Add(Me.pnlRight)
         Me.Controls.Add(Me.pnlCtrlNavList)
         Me.Controls.Add(Me.pnlTotal)
         Me.Controls.Add(Me.FreeSpacePanel)
@@ -523,6 +522,7 @@ Partial Class AutoUSBBackup
         Me.Controls.Add(Me.ApplyChangesButton)
         Me.Controls.Add(Me.StartBackupAfterTrigger)
         Me.Controls.Add(Me.StartWithWindows)
+        Me.Controls.Add(Me.pnlRight)
         Me.Controls.Add(Me.mnuMain)
         Me.MainMenuStrip = Me.mnuMain
         Me.Name = "AutoUSBBackup"
