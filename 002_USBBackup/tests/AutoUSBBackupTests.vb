@@ -294,6 +294,12 @@ Public Class AutoUSBBackupTests
     End Sub
 
     <Test>
+    Public Sub TheHelpFileLiesBesideTheProgram()
+        Dim programFolder = Path.GetDirectoryName(GetType(USBBackup.AutoUSBBackup).Assembly.Location)
+        Assert.IsTrue(File.Exists(Path.Combine(programFolder, "USBBackup.chm")))
+    End Sub
+
+    <Test>
     Public Sub FormatDateAndRemoveDuplicates()
         Assert.AreEqual(Now.Date.AddHours(0).ToLongTimeString(), Run("FormatDate", Now.Date.ToString()))
         Assert.AreEqual(#1/2/2020#.ToShortDateString(), Run("FormatDate", #1/2/2020#.ToString()))
