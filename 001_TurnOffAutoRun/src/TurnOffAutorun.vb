@@ -7,8 +7,8 @@ Public Class TurnOffAutorun
     ''' user, then for the machine.
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_TurnOffAutorun.Click
-        Dim SubKey As String = "Explorer"
-        Dim RegPath As String = "HKEY_CURRENT_USER\SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\" & SubKey
+        Dim SubKey As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
+        Dim RegPath As String = "HKEY_CURRENT_USER\" & SubKey
         Try
 
             If Registry.CurrentUser.OpenSubKey(SubKey) Is Nothing Then
@@ -25,8 +25,8 @@ Public Class TurnOffAutorun
         ' Each hive has its own Try, so an error on the user key still lets the machine key be
         ' written. Writing under HKEY_LOCAL_MACHINE normally needs elevation; without it the error
         ' is shown and the method goes on.
-        Dim SubKey_local_machine As String = "Explorer"
-        Dim RegPath_local_machine As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\" & SubKey_local_machine
+        Dim SubKey_local_machine As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
+        Dim RegPath_local_machine As String = "HKEY_LOCAL_MACHINE\" & SubKey_local_machine
         Try
 
             If Registry.LocalMachine.OpenSubKey(SubKey_local_machine) Is Nothing Then
@@ -49,8 +49,8 @@ Public Class TurnOffAutorun
     ''' this option from the full turn-off.
     ''' </summary>
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_TurnOffAutorunExceptCD.Click
-        Dim SubKey As String = "Explorer"
-        Dim RegPath As String = "HKEY_CURRENT_USER\SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\" & SubKey
+        Dim SubKey As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
+        Dim RegPath As String = "HKEY_CURRENT_USER\" & SubKey
         Try
 
             If Registry.CurrentUser.OpenSubKey(SubKey) Is Nothing Then
@@ -62,8 +62,8 @@ Public Class TurnOffAutorun
         Catch ex As Exception
             MessageBox.Show("Произошла ошибка: " & ex.ToString())
         End Try
-        Dim SubKey_local_machine As String = "Explorer"
-        Dim RegPath_local_machine As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\" & SubKey_local_machine
+        Dim SubKey_local_machine As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
+        Dim RegPath_local_machine As String = "HKEY_LOCAL_MACHINE\" & SubKey_local_machine
         Try
 
             If Registry.LocalMachine.OpenSubKey(SubKey_local_machine) Is Nothing Then
@@ -80,8 +80,8 @@ Public Class TurnOffAutorun
     End Sub
 
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_TurnOnAutorun.Click
-        Dim SubKey As String = "Explorer"
-        Dim RegPath As String = "HKEY_CURRENT_USER\SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\" & SubKey
+        Dim SubKey As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
+        Dim RegPath As String = "HKEY_CURRENT_USER\" & SubKey
         Try
 
             If Registry.CurrentUser.OpenSubKey(SubKey) Is Nothing Then
@@ -95,8 +95,8 @@ Public Class TurnOffAutorun
         Catch ex As Exception
             MessageBox.Show("Произошла ошибка: " & ex.ToString())
         End Try
-        Dim SubKey_local_machine As String = "Explorer"
-        Dim RegPath_local_machine As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\" & SubKey_local_machine
+        Dim SubKey_local_machine As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
+        Dim RegPath_local_machine As String = "HKEY_LOCAL_MACHINE\" & SubKey_local_machine
         Try
 
             If Registry.LocalMachine.OpenSubKey(SubKey_local_machine) Is Nothing Then

@@ -51,8 +51,19 @@ Public Class TurnOffAutorunTests
     End Sub
 
     <Test>
+    Public Sub TurnOnResetsAValueSetByAnotherTool()
+        For Each Hive In {Registry.CurrentUser, Registry.LocalMachine}
+            Using Key = Hive.CreateSubKey(PolicyKey)
+                Key.SetValue("NoDriveTypeAutoRun", 255, RegistryValueKind.DWord)
+            End Using
+        Next
+        Form.Button_TurnOnAutorun.PerformClick()
+        Assert.AreEqual(145, Value(Registry.CurrentUser))
+        Assert.AreEqual(145, Value(Registry.LocalMachine))
+    End Sub
+
+    <Test>
     Public Sub TurnOnLeavesAnAbsentValueAbsent()
-        Registry.CurrentUser.CreateSubKey("Explorer").Close()
         Registry.CurrentUser.CreateSubKey(PolicyKey).Close()
         Form.Button_TurnOnAutorun.PerformClick()
         Assert.IsNull(Value(Registry.CurrentUser))
