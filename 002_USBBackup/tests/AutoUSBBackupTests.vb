@@ -1,4 +1,3 @@
-Imports System.Management
 Imports System.Reflection
 
 ''' <summary>
@@ -95,6 +94,7 @@ Public Class AutoUSBBackupTests
         ' The only mount here is the program's own root, which is never offered.
         Assert.IsNull(Form.USBDriveLetter)
         ' Two removable drives, listed as DetectUsbDrives lists them.
+        CType(Field("_driveRoots"), ArrayList).AddRange({"E:", "F:"})
         CType(Field("_driveVolumeNames"), ArrayList).AddRange({"STICK", "CARD"})
         Form.SelectTool.Items.AddRange({"Click Here To Select Proper Backup Device", "", "E: (STICK (Removable)", "F: (CARD (Removable)"})
         SetField("ScanRunning", True)
@@ -188,7 +188,9 @@ Public Class AutoUSBBackupTests
         Dim stale = NewFolder("sizes/stale", "inner.txt")
         Directory.SetLastWriteTime(stale, Now.AddDays(-30))
         Assert.AreEqual(3000, Run("DirectorySize", root, 0))
-        Assert.AreEqual(1000, Run("DirectorySize", root, 7))
+        ' The stale folder's own date is old, but its file is new and counts.
+        Assert.AreEqual(2000, Run("DirectorySize", root, 7))
+        Assert.AreEqual(2000, Run("DirectorySizeBackground", root, 7))
         Assert.AreEqual(0, Run("DirectorySize", Path.Combine(Folder, "missing"), 0))
         Assert.AreEqual(3000, Run("DirectorySizeBackground", root, 0))
     End Sub
@@ -205,28 +207,36 @@ Public Class AutoUSBBackupTests
         Assert.IsTrue(File.Exists(Path.Combine(target, "sub", "b.txt")))
         Assert.IsFalse(File.Exists(Path.Combine(target, "old.txt")))
         Form.metroItemsList.Items.Clear()
+        ' A file where a subfolder must go stops that folder's copy, which counts as an error.
+        NewFolder("docs/blocked", "c.txt")
+        File.WriteAllBytes(Path.Combine(target, "blocked"), {})
         Run("BackupDirectory", source, target, 7)
         Assert.IsFalse(Form.metroItemsList.Items.Cast(Of String).Any(Function(s) s.StartsWith("Fichero copiado")))
+        Assert.AreEqual(1, Field("ErrorCount"))
     End Sub
 
     <Test>
     Public Sub AnArrivingDriveRunsThePendingBackupOfEnabledSlots()
         Dim source = NewFolder("docs", "a.txt")
-        Dim drive = NewFolder("drives/USB1")
         Cell(8, "BackupLocation").Value = source
         Cell(8, "Enabled").Value = True
         Cell(8, "BackupPercent").Value = True
         Run("ToggleAutoBackup", Form.StartBackupAfterTrigger, EventArgs.Empty)
-        Dim disk As New ManagementBaseObject("Win32_LogicalDisk")
-        disk("DeviceID") = drive
-        disk("DriveType") = "2"
-        Dim arrival As New ManagementBaseObject("__InstanceCreationEvent")
-        arrival("TargetInstance") = disk
-        Run("OnDriveArrived", Nothing, New EventArrivedEventArgs(arrival))
+        ' The watcher announces the drive on its own thread; any control it touches there throws.
+        ' The refused licence's quit timer is stopped so the form outlives the wait.
+        Form.QuitTimer.Stop()
+        Control.CheckForIllegalCrossThreadCalls = True
+        Dim drive = NewFolder("drives/USB1")
+        Dim copied = Path.Combine(drive, "docs", "a.txt")
+        Dim limit = Now.AddSeconds(20)
+        Do Until File.Exists(copied) OrElse Now > limit
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop
+        Control.CheckForIllegalCrossThreadCalls = False
+        Assert.IsTrue(File.Exists(copied))
         Assert.AreEqual(drive, Form.USBDriveLetter)
-        Assert.IsTrue(Field("BackupPending"))
-        Run("RunPendingBackup")
-        Assert.IsTrue(File.Exists(Path.Combine(drive, "docs", "a.txt")))
+        Assert.AreEqual(drive, Cell(20, "LetraUnidad").Value)
         Assert.IsFalse(Field("BackupPending"))
     End Sub
 
@@ -287,10 +297,28 @@ Public Class AutoUSBBackupTests
         Run("ConfirmExit", Form, EventArgs.Empty)
         Assert.IsFalse(Field("_exitConfirmed"))
         Assert.IsTrue(Form.Visible)
+        ' The window's close button asks too; a refused close is cancelled and stops nothing.
+        Dim closing As New FormClosingEventArgs(CloseReason.UserClosing, False)
+        Run("HandleFormClosing", Form, closing)
+        Assert.IsTrue(closing.Cancel)
+        Assert.IsTrue(Form.Visible)
         Answer = DialogResult.OK
         Run("ConfirmExit", Form, EventArgs.Empty)
         Assert.IsTrue(Field("_exitConfirmed"))
         Assert.IsFalse(Form.Visible)
+    End Sub
+
+    <Test>
+    Public Sub TheSplashShowsTheMainWindowOnce()
+        Using Splash As New USBBackup.SplashScreen()
+            Splash.Show()
+            GetType(USBBackup.SplashScreen).GetMethod("SplashTimer_Tick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(Splash, {Splash, EventArgs.Empty})
+            Assert.IsFalse(Splash.Visible)
+            Assert.IsFalse(Splash.SplashTimer.Enabled)
+        End Using
+        For Each Main In Application.OpenForms.OfType(Of USBBackup.AutoUSBBackup)().Where(Function(f) f IsNot Form).ToList()
+            Main.Dispose()
+        Next
     End Sub
 
     <Test>

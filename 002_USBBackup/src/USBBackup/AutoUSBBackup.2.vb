@@ -398,17 +398,11 @@ Partial Public Class AutoUSBBackup
                 If ((diSub.Attributes) And (FileAttributes.Hidden Or FileAttributes.System)) = 0 Then
                     Dim DirectorySize_dirySize As Long
 
-                    ' The subfolder is always walked. Its filtered total is then added only if the
-                    ' subfolder's own LastWriteTime is also within range.
+                    ' The subfolder's total is already filtered file by file, so it is added
+                    ' whatever the subfolder's own LastWriteTime is.
                     DirectorySize_dirySize = DirectorySize(diSub.FullName, DaysToBackup)
 
-                    If DaysToBackup > 0 Then
-                        If DateDiff(DateInterval.Day, diSub.LastWriteTime, Now) <= DaysToBackup Then
-                            d = d + DirectorySize_dirySize
-                        End If
-                    Else
-                        d = d + DirectorySize_dirySize
-                    End If
+                    d = d + DirectorySize_dirySize
                 End If
             Next
         Catch
@@ -440,10 +434,10 @@ Partial Public Class AutoUSBBackup
 
     Private Sub HandleFormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 
-        ' An unconfirmed close still goes through ExitApplication, and the close event itself is
-        ' cancelled.
+        ' An unconfirmed close asks first, as File > Exit does, and the close event itself is
+        ' cancelled; only a confirmed exit stops the program.
         If _exitConfirmed = False Then
-            ExitApplication()
+            ConfirmExit(sender, e)
             e.Cancel = True
         Else
             e.Cancel = False
@@ -626,7 +620,7 @@ Partial Public Class AutoUSBBackup
             SelectTool.Items.Clear()
             SelectTool.BackColor = Color.LightPink
             SelectTool.Show()
-            ' The two header items are why DriveSelected offsets the selected index by 2.
+            ' The two header items are why DriveSelected takes only indexes above 1.
             SelectTool.Items.Add("Click Here To Select Proper Backup Device")
             SelectTool.Items.Add(String.Empty)
 
@@ -658,7 +652,7 @@ Partial Public Class AutoUSBBackup
                 ' The first two characters of an item such as "E: (Label (Removable)" are the
                 ' drive letter.
                 Me.USBDriveLetter = SelectTool.Items.Item(Previous_Option).ToString.Substring(0, 2)
-                Me.USBDriveName = _driveVolumeNames(Previous_Option - 2)
+                Me.USBDriveName = _driveVolumeNames(_driveRoots.IndexOf(USBDriveLetter))
                 USBSystem_Info.Text = "USB Detected: " + USBDriveLetter
                 USBBackupLocations.Rows(20).Cells("BackupLocation").Value = USBDriveLetter
             Else

@@ -168,6 +168,7 @@ Partial Public Class AutoUSBBackup
                         ShowStatusMessage(StringTable.bz(769374832), StringTable.bz(769363682))
             End Select
         End If
+        originalFont.Dispose()
     End Sub
 
     Private Sub OnGridCellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles dgvFileDirectory.CellClick
@@ -177,6 +178,7 @@ Partial Public Class AutoUSBBackup
                                                         FontStyle.Regular)
         ' Header clicks have index -1, so only a click on a real cell clears the folder text.
         If e.ColumnIndex > -1 AndAlso e.RowIndex > -1 Then rtxFolderName.Clear()
+        originalFont.Dispose()
     End Sub
 
     Private Sub OnClearRegistryClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuClearRegistry.Click
@@ -268,17 +270,10 @@ Partial Public Class AutoUSBBackup
         Try
             For Each dirSubInfo As System.IO.DirectoryInfo In dirInfo.GetDirectories
                 If (dirSubInfo.Attributes And (FileAttributes.Hidden Or FileAttributes.System)) = 0 Then
-                    ' The subfolder is always scanned, but its total is only added when the
-                    ' subfolder's own write or creation date is within the limit.
+                    ' The subfolder's total is already filtered file by file, so it is added
+                    ' whatever the subfolder's own dates are.
                     lngTotalSubSize = DirectorySizeBackground(dirSubInfo.FullName, DaysToBackup)
-                    If DaysToBackup > 0 Then
-                        If DateDiff(DateInterval.Day, dirSubInfo.LastWriteTime, Now) <= DaysToBackup Or
-                            DateDiff(DateInterval.Day, dirSubInfo.CreationTime, Now) <= DaysToBackup Then
-                            lngDirSize += lngTotalSubSize
-                        End If
-                    Else
-                        lngDirSize += lngTotalSubSize
-                    End If
+                    lngDirSize += lngTotalSubSize
                 End If
             Next
         Catch
@@ -292,8 +287,7 @@ Partial Public Class AutoUSBBackup
 #Region "Background Worker Events"
 
     Private Sub AttachWorkerEvents()
-        ' RunSizeScan touches grid and text controls directly from the worker thread, which
-        ' depends on this check being off.
+        ' RunSizeScan hands its grid and text access to the UI thread with Invoke.
         Control.CheckForIllegalCrossThreadCalls = False
         _backgroundWorker.WorkerReportsProgress = True
         _backgroundWorker.WorkerSupportsCancellation = True
@@ -317,24 +311,26 @@ Partial Public Class AutoUSBBackup
     End Sub
 
     Private Sub RunSizeScan(ByVal sender As Object, ByVal e As DoWorkEventArgs)
-        ' Reads grid cells on the worker thread and writes them back; AttachWorkerEvents turning
-        ' off the cross-thread check is what keeps these calls from throwing.
+        ' Runs on the worker thread; only the folder scans run here, and every grid and text
+        ' access is handed to the UI thread with Invoke.
         Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
         Dim totalDgvFileDirectorySizeMB, totalDgvFileFileDirectorySizeMB As Long
-        rtxStatus.Refresh()
-        ' First pass marks every checked row whose path is longer than two characters, so all
-        ' pending rows show the same text before any slow scan starts.
-        For n As Integer = 0 To 19
-            If dgvFileDirectory.Rows(n).Cells(StringTable.bz(769364611)).Value = True And _
-                  dgvFileDirectory.Rows(n).Cells(StringTable.bz(769364918)).Value.ToString.Length > 2 Then
-                dgvFileDirectory.Rows(n).Cells(StringTable.bz(769364630)).Value = StringTable.bz(769375256)
-                dgvFileDirectory.Rows(n).Cells(StringTable.bz(769364655)).Value = StringTable.bz(769375256)
-                If IsDBNull(dgvFileDirectory.Rows(n).Cells(StringTable.bz(769364877)).Value) Then _
-                    dgvFileDirectory.Rows(n).Cells(StringTable.bz(769364877)).Value = StringTable.bz(769364910)
-            End If
-        Next
-        dgvFileDirectory.Rows(20).Cells(StringTable.bz(769364630)).Value = StringTable.bz(769375256)
-        dgvFileDirectory.Rows(20).Cells(StringTable.bz(769364655)).Value = StringTable.bz(769375256)
+        Invoke(Sub()
+                   rtxStatus.Refresh()
+                   ' First pass marks every checked row whose path is longer than two characters, so all
+                   ' pending rows show the same text before any slow scan starts.
+                   For n As Integer = 0 To 19
+                       If dgvFileDirectory.Rows(n).Cells(StringTable.bz(769364611)).Value = True And _
+                             dgvFileDirectory.Rows(n).Cells(StringTable.bz(769364918)).Value.ToString.Length > 2 Then
+                           dgvFileDirectory.Rows(n).Cells(StringTable.bz(769364630)).Value = StringTable.bz(769375256)
+                           dgvFileDirectory.Rows(n).Cells(StringTable.bz(769364655)).Value = StringTable.bz(769375256)
+                           If IsDBNull(dgvFileDirectory.Rows(n).Cells(StringTable.bz(769364877)).Value) Then _
+                               dgvFileDirectory.Rows(n).Cells(StringTable.bz(769364877)).Value = StringTable.bz(769364910)
+                       End If
+                   Next
+                   dgvFileDirectory.Rows(20).Cells(StringTable.bz(769364630)).Value = StringTable.bz(769375256)
+                   dgvFileDirectory.Rows(20).Cells(StringTable.bz(769364655)).Value = StringTable.bz(769375256)
+               End Sub)
 
         ' Cancellation is checked only between rows, so a folder already being scanned runs to the
         ' end before the loop stops.
@@ -345,12 +341,12 @@ Partial Public Class AutoUSBBackup
                 Exit For
             Else
                 _backgroundWorker.ReportProgress(i)
-                If dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364611)).Value = True And _
-                    dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364918)).Value.ToString.Length > 2 Then
-                    Dim fullpath As Object = dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364918)).Value
+                If Invoke(Function() dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364611)).Value = True And _
+                    dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364918)).Value.ToString.Length > 2) Then
+                    Dim fullpath As Object = Invoke(Function() dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364918)).Value)
                     ' Val reads only a leading number; text that does not start with digits gives
                     ' 0, which means no date filter and the full size.
-                    Dim DaysToBackup As Integer = Val(dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364877)).Value)
+                    Dim DaysToBackup As Integer = Val(Invoke(Function() dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364877)).Value))
                     ' Rows 0, 1, 2 and 4 always scan the user's special folders, whatever path the
                     ' grid shows; row 3 and rows 5 to 19 use the grid path.
                     Select Case i
@@ -363,7 +359,7 @@ Partial Public Class AutoUSBBackup
                     Dim dgvFileDirectorySizeMB, dgvFileFileDirectorySizeMB As Long
                     ' A flag of -1 set by ResetGridValues is not True, so such rows get -1 for
                     ' both sizes and show the placeholder text instead of a number.
-                    If dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364865)).Value = True Then
+                    If Invoke(Function() dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364865)).Value = True) Then
                         ' Bytes become MB as a Double and are rounded to Long, e.g. 786,432 bytes
                         ' = 0.75 MB becomes 1, while 524,288 bytes = 0.5 MB becomes 0.
                         dgvFileDirectorySizeMB = _
@@ -377,28 +373,32 @@ Partial Public Class AutoUSBBackup
                     Const sizeLimit As Integer = 1
                     ' Only values of at least one MB go into the totals, so rows shown with the
                     ' below-limit text add nothing to row 20.
-                    If dgvFileDirectorySizeMB < 0 Then
-                        dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364655)).Value = StringTable.bz(769364910)
-                    ElseIf dgvFileDirectorySizeMB < sizeLimit Then
-                        dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364655)).Value = StringTable.bz(769362900)
-                    Else
-                        dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364655)).Value = dgvFileDirectorySizeMB
-                        totalDgvFileDirectorySizeMB += dgvFileDirectorySizeMB
-                    End If
-                    If dgvFileFileDirectorySizeMB < 0 Then
-                        dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364630)).Value = StringTable.bz(769364910)
-                    ElseIf dgvFileFileDirectorySizeMB < sizeLimit Then
-                        dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364630)).Value = StringTable.bz(769362900)
-                    Else
-                        dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364630)).Value = dgvFileFileDirectorySizeMB
-                        totalDgvFileFileDirectorySizeMB += dgvFileFileDirectorySizeMB
-                    End If
+                    Invoke(Sub()
+                               If dgvFileDirectorySizeMB < 0 Then
+                                   dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364655)).Value = StringTable.bz(769364910)
+                               ElseIf dgvFileDirectorySizeMB < sizeLimit Then
+                                   dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364655)).Value = StringTable.bz(769362900)
+                               Else
+                                   dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364655)).Value = dgvFileDirectorySizeMB
+                                   totalDgvFileDirectorySizeMB += dgvFileDirectorySizeMB
+                               End If
+                               If dgvFileFileDirectorySizeMB < 0 Then
+                                   dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364630)).Value = StringTable.bz(769364910)
+                               ElseIf dgvFileFileDirectorySizeMB < sizeLimit Then
+                                   dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364630)).Value = StringTable.bz(769362900)
+                               Else
+                                   dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364630)).Value = dgvFileFileDirectorySizeMB
+                                   totalDgvFileFileDirectorySizeMB += dgvFileFileDirectorySizeMB
+                               End If
+                           End Sub)
                 End If
             End If
         Next
         ' Row 20 holds the totals; after a cancel it gets the sums of the rows finished so far.
-        dgvFileDirectory.Rows(20).Cells(StringTable.bz(769364630)).Value = totalDgvFileFileDirectorySizeMB
-        dgvFileDirectory.Rows(20).Cells(StringTable.bz(769364655)).Value = totalDgvFileDirectorySizeMB
+        Invoke(Sub()
+                   dgvFileDirectory.Rows(20).Cells(StringTable.bz(769364630)).Value = totalDgvFileFileDirectorySizeMB
+                   dgvFileDirectory.Rows(20).Cells(StringTable.bz(769364655)).Value = totalDgvFileDirectorySizeMB
+               End Sub)
     End Sub
 
     Private Sub OnSizeScanCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)

@@ -165,6 +165,7 @@ Partial Public Class AutoUSBBackup
                     BackupDirectory(fileSystemInfos(index).FullName, currentFile, daysMore) 'Creates the next folder to Copy
                 Catch ex As Exception
                     metroItemsList.Items.Add(fileSystemInfos(index).FullName)
+                    ErrorCount += 1
                 End Try
             End If
         Next index
@@ -285,8 +286,8 @@ Partial Public Class AutoUSBBackup
 
 
     ''' <summary>
-    ''' Raised by WMI on a worker thread. Invoke marshals each message to the UI thread and waits
-    ''' for it to be handled.
+    ''' Raised by WMI on a worker thread. Invoke marshals each message and each change to the
+    ''' form's controls to the UI thread and waits for it to be handled.
     ''' </summary>
     Private Sub OnDriveArrived(ByVal sender As Object, ByVal e As EventArrivedEventArgs) Handles watch.EventArrived
 
@@ -296,6 +297,8 @@ Partial Public Class AutoUSBBackup
         Dim mboProperty As ManagementBaseObject = CType(targetInstance("TargetInstance"), ManagementBaseObject)
 
         If targetInstance.ClassPath.ClassName = "__InstanceCreationEvent" Then ' When a device is inserted
+            ' The letter is known before the messages below, so code 1 shows the new drive.
+            If mboProperty("DriveType") = "2" Then USBDriveLetter = FindDrive(mboProperty("DeviceID"))
             ' Only the last character of each message is read as a code, so idx 5 down to 1 fire
             ' HandleStatusMessage codes 5 to 1 in turn. 11 passes of 500 ms take 5.5 seconds.
             Dim idx As Integer = 10
@@ -308,18 +311,19 @@ Partial Public Class AutoUSBBackup
             Invoke(postMessage, "$ Has retirado el dispositivo")
             ' DriveType 2 is a removable disk in WMI's logical-disk numbering.
             If mboProperty("DriveType") = "2" Then
-                USBDriveLetter = FindDrive(mboProperty("DeviceID"))
-                driveListView.Clear()
-                LayoutTextBoxes()
-                For Each ctrl As Control In Me.Controls
-                    ctrl.Enabled = True
-                Next
+                Invoke(Sub()
+                           driveListView.Clear()
+                           LayoutTextBoxes()
+                           For Each ctrl As Control In Me.Controls
+                               ctrl.Enabled = True
+                           Next
+                       End Sub)
 
                 Dim letterDrive As DriveInfo = My.Computer.FileSystem.GetDriveInfo(USBDriveLetter)
                 USBDriveName = letterDrive.VolumeLabel
 
                 Invoke(postMessage, "CopyFrom" & USBDriveLetter & " is not busy")
-                UpdateDriveList()
+                Invoke(New MethodInvoker(AddressOf UpdateDriveList))
 
                 ' With backup enabled the drive is marked pending and its size shown. Otherwise
                 ' only a waiting message is posted.
@@ -327,7 +331,7 @@ Partial Public Class AutoUSBBackup
                     BackupPending = True
                     ShowDriveInfo()
                 Else
-                    Invoke(postMessage, "CopyFrom" & USBDriveLetter & ": " & USBDriveName & " is waiting in the background in case you want to quickly copy new Files")
+                    Invoke(postMessage, "CopyFrom" & USBDriveLetter & ": " & USBDriveName & " is waiting in the background in case you want to quickly copy new Files2")
                 End If
             End If
         End If
@@ -338,27 +342,29 @@ Partial Public Class AutoUSBBackup
                 If mboProperty("DriveType") = "2" Then
                     Invoke(postMessage, "$ Has retirado el dispositivo")
                     Invoke(postMessage, "$ Por favor, no extraiga el dispositivo sin realizar antes la copia de seguridad de sus ficheros")
-                    ' The balloon tip is shown, for 3000 ms, only while the window is minimized.
-                    If Me.WindowState <> FormWindowState.Minimized Then
-                        MetroBalloonTip1.Visible = False
-                    Else
-                        MetroBalloonTip1.Visible = False
-                        ShowStatusMessage("\PeopleBackup", "Photos")
-                        MetroBalloonTip1.Visible = True
-                        MetroBalloonTip1.ShowBalloonTip(3000)
-                    End If
-                    Invoke(postMessage, "DriveStatus")
+                    Invoke(Sub()
+                               ' The balloon tip is shown, for 3000 ms, only while the window is minimized.
+                               If Me.WindowState <> FormWindowState.Minimized Then
+                                   MetroBalloonTip1.Visible = False
+                               Else
+                                   MetroBalloonTip1.Visible = False
+                                   ShowStatusMessage("\PeopleBackup", "Photos")
+                                   MetroBalloonTip1.Visible = True
+                                   MetroBalloonTip1.ShowBalloonTip(3000)
+                               End If
+                               Invoke(postMessage, "DriveStatus")
 
-                    UpdateDataGridViewMsg()
-                    driveListView.Clear()
-                    LayoutTextBoxes()
-                    For Each ctrl As Control In Me.Controls
-                        ctrl.Enabled = True
-                    Next
+                               UpdateDataGridViewMsg()
+                               driveListView.Clear()
+                               LayoutTextBoxes()
+                               For Each ctrl As Control In Me.Controls
+                                   ctrl.Enabled = True
+                               Next
+                           End Sub)
                 End If
                 Invoke(postMessage, "DriveNotConnected")
             End If
-            UpdateDriveList()
+            Invoke(New MethodInvoker(AddressOf UpdateDriveList))
         End If
     End Sub
 

@@ -418,8 +418,8 @@ Partial Public Class AutoUSBBackup
     Private Sub SetRegistryDefaults(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuRegistryDefaults.Click
 
         Try
-            If Registry.LocalMachine.OpenSubKey("Software\USBBackup") Is Nothing Then
-                My.Computer.Registry.CurrentUser.CreateSubKey("Software\USBBackup")
+            If Registry.CurrentUser.OpenSubKey("Software\USBBackup") Is Nothing Then
+                My.Computer.Registry.CurrentUser.CreateSubKey("Software\USBBackup").Close()
             End If
             ' SetValue creates the Settings key if it does not exist.
             My.Computer.Registry.SetValue("HKEY_CURRENT_USER\Software\USBBackup\Settings", "Options", 255, RegistryValueKind.DWord)

@@ -155,7 +155,7 @@ Partial Public Class AutoUSBBackup
         If My.Computer.Registry.GetValue(StringTable.bz(769364575), StringTable.bz(769364489), Nothing) Is Nothing Then
             _firstRun = True
 
-            My.Computer.Registry.CurrentUser.CreateSubKey(StringTable.bz(769364504))
+            My.Computer.Registry.CurrentUser.CreateSubKey(StringTable.bz(769364504)).Close()
             My.Computer.Registry.SetValue(StringTable.bz(769366635), StringTable.bz(769364529), StringTable.bz(769364543))
             My.Computer.Registry.SetValue(StringTable.bz(769366635), StringTable.bz(769365422), StringTable.bz(769364910))
             My.Computer.Registry.SetValue(StringTable.bz(769366635), StringTable.bz(769365432), True)
@@ -163,7 +163,7 @@ Partial Public Class AutoUSBBackup
             My.Computer.Registry.SetValue(StringTable.bz(769366635), StringTable.bz(769365339), False)
             My.Computer.Registry.SetValue(StringTable.bz(769366635), StringTable.bz(769366550), False)
             For i As Integer = 0 To 19
-                My.Computer.Registry.CurrentUser.CreateSubKey(StringTable.bz(769365354) & i)
+                My.Computer.Registry.CurrentUser.CreateSubKey(StringTable.bz(769365354) & i).Close()
 
                 My.Computer.Registry.SetValue(StringTable.bz(769365248) & i, StringTable.bz(769365292), False)
 

@@ -35,6 +35,8 @@ Public Class SplashScreen
     End Sub
 
     Private Sub SplashTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SplashTimer.Tick
+        ' Stopped first, as a click does, so the main form is shown only once.
+        SplashTimer.Stop()
         AutoUSBBackup.Show()
         Me.Hide()
     End Sub
