@@ -6,7 +6,7 @@ Public Class TurnOffAutorun
     ''' Writes 255 (0xFF, every drive-type bit set) to NoDriveTypeAutoRun, first for the current
     ''' user, then for the machine.
     ''' </summary>
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_TurnOffAutorun.Click
+    Private Sub Button_TurnOffAutorun_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_TurnOffAutorun.Click
         Dim SubKey As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
         Dim RegPath As String = "HKEY_CURRENT_USER\" & SubKey
         Try
@@ -48,7 +48,7 @@ Public Class TurnOffAutorun
     ''' 223 is 0xDF, which is 255 with only bit 0x20 cleared. That single bit is all that separates
     ''' this option from the full turn-off.
     ''' </summary>
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_TurnOffAutorunExceptCD.Click
+    Private Sub Button_TurnOffAutorunExceptCD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_TurnOffAutorunExceptCD.Click
         Dim SubKey As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
         Dim RegPath As String = "HKEY_CURRENT_USER\" & SubKey
         Try
@@ -79,7 +79,7 @@ Public Class TurnOffAutorun
 
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_TurnOnAutorun.Click
+    Private Sub Button_TurnOnAutorun_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_TurnOnAutorun.Click
         Dim SubKey As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
         Dim RegPath As String = "HKEY_CURRENT_USER\" & SubKey
         Try
@@ -111,7 +111,7 @@ Public Class TurnOffAutorun
 
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub TurnOffAutorun_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Replaces the "Form1" title set by the designer.
         Me.Text = "Петров Иван 9-А(М)"
 
@@ -121,7 +121,7 @@ Public Class TurnOffAutorun
         Application.Exit()
     End Sub
 
-    Private Sub Button1_Click_1(sender As System.Object, e As System.EventArgs) Handles Button1.Click
+    Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles Button1.Click
         Process.Start("http://reg.ru/")
     End Sub
 End Class
