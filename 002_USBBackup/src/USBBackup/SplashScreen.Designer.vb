@@ -31,7 +31,7 @@ Partial Class SplashScreen
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.BackgroundImage = Global.Resources2.MainScreen
+        Me.BackgroundImage = Global.Resources.MainScreen
         Me.ClientSize = New System.Drawing.Size(1023, 769)
         Me.ControlBox = False
         Me.Name = "SplashScreen"

@@ -6,7 +6,7 @@ Imports System
 <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Resources.Tools.StronglyTypedResourceBuilder", "4.0.0.0"),  _
  Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
  Global.Microsoft.VisualBasic.HideModuleNameAttribute()>  _
-Friend Module Resources2
+Friend Module Resources
 
     Private resourceMan As Global.System.Resources.ResourceManager
 
@@ -19,7 +19,7 @@ Friend Module Resources2
     Friend ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
         Get
             If Object.ReferenceEquals(resourceMan, Nothing) Then
-                Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("Resources", GetType(Resources2).Assembly)
+                Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("Resources", GetType(Resources).Assembly)
                 resourceMan = temp
             End If
             Return resourceMan

@@ -543,7 +543,7 @@ Partial Public Class AutoUSBBackup
 
     Private Sub ShowBalloonTip2(ByVal MessageLine1 As String, ByVal Title As String)
 
-        SystemTrayControl.Icon = Resources2.AppIcon
+        SystemTrayControl.Icon = Resources.AppIcon
 
         SystemTrayControl.BalloonTipTitle = Title
         SystemTrayControl.BalloonTipText = MessageLine1
