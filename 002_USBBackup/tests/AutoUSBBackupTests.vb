@@ -97,14 +97,14 @@ Public Class AutoUSBBackupTests
         CType(Field("_driveRoots"), ArrayList).AddRange({"E:", "F:"})
         CType(Field("_driveVolumeNames"), ArrayList).AddRange({"STICK", "CARD"})
         Form.SelectTool.Items.AddRange({"Click Here To Select Proper Backup Device", "", "E: (STICK (Removable)", "F: (CARD (Removable)"})
-        SetField("ScanRunning", True)
+        SetField("AwaitingDriveChoice", True)
         Form.SelectTool.SelectedIndex = 3
         Assert.AreEqual("F:", Form.USBDriveLetter)
         Assert.AreEqual("CARD", Form.USBDriveName)
         Assert.AreEqual("F:", Cell(20, "BackupLocation").Value)
         Assert.AreEqual("USB Detected: F:", Form.USBSystem_Info.Text)
         Registry.SetValue("HKEY_CURRENT_USER\SOFTWARE\TalviDex\USBBackup", "BackupEventPath", "G:")
-        SetField("ScanRunning", True)
+        SetField("AwaitingDriveChoice", True)
         Form.SelectTool.SelectedIndex = 0
         Assert.AreEqual("G:", Cell(20, "BackupLocation").Value)
         Assert.AreEqual("USB Not Detected Properly", Form.USBSystem_Info.Text)
@@ -159,7 +159,7 @@ Public Class AutoUSBBackupTests
         Cell(9, "Enabled").Value = True
         Cell(10, "BackupLocation").Value = "D:"
         AnswerDialogs(DialogResult.OK)
-        Run("RunBackup", Form.ApplyChangesButton, EventArgs.Empty)
+        Run("ApplyChanges", Form.ApplyChangesButton, EventArgs.Empty)
         Assert.AreEqual(Color.LightGreen, Form.ApplyChangesButton.BackColor)
         Assert.AreEqual("Z:\docs", Saved("\Backup8", "BackupDirectory"))
         Assert.AreEqual("True", Saved("\Backup8", "BackupPercent"))
@@ -176,7 +176,7 @@ Public Class AutoUSBBackupTests
         Cell(8, "BackupLocation").Value = Folder
         Cell(8, "Progress").Value = "week"
         AnswerDialogs(DialogResult.OK)
-        Run("RunBackup", Form.ApplyChangesButton, EventArgs.Empty)
+        Run("ApplyChanges", Form.ApplyChangesButton, EventArgs.Empty)
         Assert.IsNull(Saved("\Backup8", "BackupDirectory"))
     End Sub
 

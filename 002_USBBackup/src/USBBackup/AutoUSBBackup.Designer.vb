@@ -73,7 +73,7 @@ Partial Class AutoUSBBackup
         Me.mnuWindowsStartup = New System.Windows.Forms.ToolStripMenuItem
         Me.mnuHelp = New System.Windows.Forms.ToolStripMenuItem
         Me.TrayIcon = New System.Windows.Forms.NotifyIcon(Me.components)
-        ' ShowBalloonTip2 sets up the same tray icon that ToggleTrayIcon then shows.
+        ' PrepareTrayBalloon sets up the same tray icon that ToggleTrayIcon then shows.
         Me.SystemTrayControl = Me.TrayIcon
         Me.MetroBalloonTip1 = New System.Windows.Forms.NotifyIcon(Me.components)
         Me.QuitTimer = New System.Windows.Forms.Timer(Me.components)

@@ -289,7 +289,7 @@ Partial Public Class AutoUSBBackup
     ''' Raised by WMI on a worker thread. Invoke marshals each message and each change to the
     ''' form's controls to the UI thread and waits for it to be handled.
     ''' </summary>
-    Private Sub OnDriveArrived(ByVal sender As Object, ByVal e As EventArrivedEventArgs) Handles watch.EventArrived
+    Private Sub OnDriveChanged(ByVal sender As Object, ByVal e As EventArrivedEventArgs) Handles watch.EventArrived
 
         'USB Plugged Event
         Dim postMessage As New MessageCallback(AddressOf HandleStatusMessage)
@@ -413,7 +413,7 @@ Partial Public Class AutoUSBBackup
         ' The trailing "1" after "GB" is HandleMessage's status-line code and is stripped before
         ' display.
         Invoke(postMessage, "$ Unidad " & USBDriveLetter & " " & USBName & " - Espacio total: " & DriveLetterTotalSpaceMB & " MB / " & DriveLetterTotalSpaceGB & " GB, espacio libre: " & DriveLetterFreeSpaceMB & " MB / " & DriveLetterFreeSpaceGB & " GB1")
-        CreateModeTimer()
+        StartBackupTimer()
     End Sub
 
     ''' <summary>
@@ -433,7 +433,7 @@ Partial Public Class AutoUSBBackup
             ' Code 2 prepares a scan. The log covers the grid on a yellow background, Metro
             ' buttons are disabled, and the drive-not-inserted timer stops until
             ' HandleStatusMessage code 4 restarts it.
-            ScanRunning = False
+            AwaitingDriveChoice = False
             metroItemsList.BringToFront()
             metroItemsList.Width = metroDataGridView1.Width
             metroItemsList.Height = metroDataGridView1.Height + 10

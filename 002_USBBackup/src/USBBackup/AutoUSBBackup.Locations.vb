@@ -7,7 +7,7 @@ Partial Public Class AutoUSBBackup
     Dim _configChanged As Boolean
     Public USBDriveName As String
     Public USBDriveLetter As String
-    Dim ScanRunning As Boolean
+    Dim AwaitingDriveChoice As Boolean
     ''' <summary>
     ''' These four drive lists are filled in the same order by DetectUsbDrives, so one index refers
     ''' to the same drive in each.
@@ -264,7 +264,7 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub ApplyChanges(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCalculateSizes.Click
+    Private Sub CalculateSizes(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuCalculateSizes.Click
 
         If MessageBox.Show("We suggest using select files to add existing filtered selection to help free up space." + vbNewLine + vbNewLine + "Would you like to add this path to the selected files as well?", "AutoUSBBackup", MessageBoxButtons.OKCancel) = System.Windows.Forms.DialogResult.Cancel Then
             ShowStatusMessage("Changes have not been saved", "AutoUSBBackup")
@@ -464,7 +464,7 @@ Partial Public Class AutoUSBBackup
 
             ShowStatusMessage("Auto Start has been disabled", "AutoUSBBackup")
         End If
-        UpdateValueColumn()
+        ShowTargetFreeSpace()
 
     End Sub
 
@@ -487,7 +487,7 @@ Partial Public Class AutoUSBBackup
             StartWithWindows.Text = "Start with windows (Disabled)"
             ShowStatusMessage("Start with windows has been disabled", "AutoUSBBackup")
         End If
-        UpdateValueColumn()
+        ShowTargetFreeSpace()
 
     End Sub
 
@@ -519,7 +519,7 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub RunBackup(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ApplyChangesButton.Click
+    Private Sub ApplyChanges(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ApplyChangesButton.Click
 
         If MessageBox.Show("Are you sure you want to save the path field and skip the manual selector for backup paths?", "Confirm change", MessageBoxButtons.OKCancel) = System.Windows.Forms.DialogResult.Cancel Then
             ShowStatusMessage("Changes have not been saved", "AutoUSBBackup")
@@ -541,7 +541,7 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub ShowBalloonTip2(ByVal MessageLine1 As String, ByVal Title As String)
+    Private Sub PrepareTrayBalloon(ByVal MessageLine1 As String, ByVal Title As String)
 
         SystemTrayControl.Icon = Resources.AppIcon
 
@@ -634,17 +634,17 @@ Partial Public Class AutoUSBBackup
                 End If
             Next
             ' This flag lets DriveSelected act only once per listing.
-            ScanRunning = True
+            AwaitingDriveChoice = True
         End If
 
-        UpdateValueColumn()
+        ShowTargetFreeSpace()
 
     End Sub
 
     Private Sub DriveSelected(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SelectTool.SelectedIndexChanged
 
-        If ScanRunning = True Then
-            ScanRunning = False
+        If AwaitingDriveChoice = True Then
+            AwaitingDriveChoice = False
             Dim Previous_Option As Integer
             Previous_Option = SelectTool.SelectedIndex
             ' Index 0, 1 or -1 means a header, the blank line or no selection was picked.
@@ -663,7 +663,7 @@ Partial Public Class AutoUSBBackup
             End If
             SelectTool.Hide()
             LocationList.Hide()
-            UpdateValueColumn()
+            ShowTargetFreeSpace()
         End If
 
     End Sub

@@ -250,7 +250,7 @@ Partial Public Class AutoUSBBackup
         Else
             ' The balloon text is set before the icon is shown and the balloon opens. 3000 is the
             ' timeout in milliseconds.
-            ShowBalloonTip2("USB Backup", "The program is still running in the tray.")
+            PrepareTrayBalloon("USB Backup", "The program is still running in the tray.")
             TrayIcon.Visible = True
             TrayIcon.ShowBalloonTip(3000)
         End If
@@ -397,7 +397,7 @@ Partial Public Class AutoUSBBackup
 
     End Sub
 
-    Private Sub UpdateStatusLabel(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrShowNews.Tick
+    Private Sub ShowInsertDriveHint(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrShowNews.Tick
 
         ' More than 5 lines means the box already holds content, so only the cover is removed.
         If rtbStatus.Lines.Count() > 5 Then
@@ -435,7 +435,7 @@ Partial Public Class AutoUSBBackup
         CheckLicense()
     End Sub
 
-    Private Sub OnRestoreRequested(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles QuitTimer.Tick
+    Private Sub OnQuitTimerTick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles QuitTimer.Tick
         ' Set before the call so the flag is already True while ExitApplication runs.
         _exitConfirmed = True
         ExitApplication()

@@ -14,7 +14,7 @@ Partial Public Class AutoUSBBackup
         _enabledValues = New ArrayList : _rowPaths = New ArrayList : _lastRunDates = New ArrayList : _rowSizes = New ArrayList
         _folderPaths = New ArrayList : _deviceIds = New ArrayList
         _driveRoots = New ArrayList : _driveLabels = New ArrayList : _driveVolumeNames = New ArrayList : _driveTypes = New ArrayList
-        _repository = New UsbGridBuilder()
+        _gridBuilder = New UsbGridBuilder()
         ' Slots 0 to 19 and the target row 20 start with the values RefreshBackupList gives an unset slot.
         For i As Integer = 0 To 20
             USBBackupLocations.Rows.Add(i + 1, False, "Set Custom Backup Path", "Browse", "Unknown", "Unknown", "Unknown", "0", False, "Remove", String.Empty)
@@ -34,7 +34,7 @@ Partial Public Class AutoUSBBackup
     End Sub
 
     ''' <summary>Row 20 shows the free space, in MB, of the chosen backup drive.</summary>
-    Private Sub UpdateValueColumn()
+    Private Sub ShowTargetFreeSpace()
         Try
             USBBackupLocations.Rows(20).Cells("Total_Size_for_Direcotry").Value = My.Computer.FileSystem.GetDriveInfo(USBDriveLetter & "\").AvailableFreeSpace \ 1024 \ 1024
         Catch
@@ -76,9 +76,9 @@ Partial Public Class AutoUSBBackup
     ''' Starts the pending backup a second after the drive's space is shown. ShowDriveInfo runs on
     ''' the watcher's thread, so the timer is made on the form's own.
     ''' </summary>
-    Private Sub CreateModeTimer()
+    Private Sub StartBackupTimer()
         If InvokeRequired Then
-            BeginInvoke(New MethodInvoker(AddressOf CreateModeTimer))
+            BeginInvoke(New MethodInvoker(AddressOf StartBackupTimer))
             Return
         End If
         Dim modeTimer As New Timer With {.Interval = 1000}

@@ -238,7 +238,7 @@ Partial Public Class AutoUSBBackup
         ShowStatusMessage(StringTable.bz(769375408), StringTable.bz(769364102))
     End Sub
 
-    Private Sub OnStopTimerClick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrStatusRevert.Tick
+    Private Sub OnStatusRevertTick(ByVal sender As Object, ByVal e As EventArgs) Handles tmrStatusRevert.Tick
         tmrStatusRevert.Stop()
         rtxStatus.Text = String.Empty
     End Sub

@@ -6,7 +6,7 @@ Partial Public Class AutoUSBBackup
 
     Private SavedWidth As Integer
     Private SavedHeight As Integer
-    Private _repository As UsbGridBuilder
+    Private _gridBuilder As UsbGridBuilder
     Private _enabledValues As ArrayList
     Private _rowPaths As ArrayList
     Private _rowSizes As ArrayList
@@ -73,11 +73,11 @@ Partial Public Class AutoUSBBackup
         ' the data source is re-read because the rebuild replaces it.
         If dt Is Nothing Then
             rTips.Columns.Clear()
-            _repository.BuildUsbGrid()
+            _gridBuilder.BuildUsbGrid()
             dt = rTips.DataSource
         ElseIf Not dt.TableName = StringTable.bz(769364968) Then
             rTips.Columns.Clear()
-            _repository.BuildUsbGrid()
+            _gridBuilder.BuildUsbGrid()
             dt = rTips.DataSource
         End If
 
