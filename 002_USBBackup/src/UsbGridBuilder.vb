@@ -14,11 +14,11 @@ Public Class UsbGridBuilder
         ''dgvAutoBackup - External USB
         ''************************
 
-        Dim rowEntries, topOffset, gridDynamicWidth As Integer
+        Dim leftOffset, topOffset, gridDynamicWidth As Integer
         Dim column As DataGridViewColumn
 
         ' Used below as the number of 20px rows the grid height makes room for.
-        Dim presetColumnCount As Integer = 21
+        Dim presetRowCount As Integer = 21
         Dim tblAutoBackup_Status As DataTable
 
         tblAutoBackup_Status = New DataTable
@@ -82,7 +82,7 @@ Public Class UsbGridBuilder
             .DefaultCellStyle.WrapMode = DataGridViewTriState.True
             ' Must follow the two heights above because it reads them: 40 + 20 * 21 = 460px. Rows
             ' beyond 21 need the vertical scrollbar.
-            .Height = ((.ColumnHeadersHeight + .RowTemplate.Height * presetColumnCount))
+            .Height = ((.ColumnHeadersHeight + .RowTemplate.Height * presetRowCount))
 
             .SelectionMode = DataGridViewSelectionMode.CellSelect
             .AllowUserToResizeColumns = False
@@ -273,13 +273,13 @@ Public Class UsbGridBuilder
             Next
             .Width = gridDynamicWidth
 
-            ' rowEntries at 0 takes nothing off Left; topOffset raises the grid 20px above centre.
-            rowEntries = 0
+            ' leftOffset at 0 takes nothing off Left; topOffset raises the grid 20px above centre.
+            leftOffset = 0
             topOffset = 20
             ' Form Width and Height are outer sizes that include border and caption. Integer
             ' division, e.g. form 1000 wide: (1000 - 960) \ 2 - 8 = 12. A form narrower than 944px
             ' gives a negative Left and the grid starts past the left edge.
-            .Left = (My.Forms.AutoUSBBackup.Width - My.Forms.AutoUSBBackup.dgvAutoBackup.Width) \ 2 - 8 - rowEntries
+            .Left = (My.Forms.AutoUSBBackup.Width - My.Forms.AutoUSBBackup.dgvAutoBackup.Width) \ 2 - 8 - leftOffset
             ' e.g. form 600 high: (600 - 460) \ 2 - 20 = 50.
             .Top = (My.Forms.AutoUSBBackup.Height - My.Forms.AutoUSBBackup.dgvAutoBackup.Height) \ 2 - topOffset
 

@@ -16,46 +16,46 @@ Partial Public Class AutoUSBBackup
     Private LicenseStatus As String
 
     ''' <summary>
-    ''' Mirrors sDir into foundRootName, copying files whose newer date is within daysMore days and
+    ''' Mirrors sDir into targetDir, copying files whose newer date is within daysBack days and
     ''' recursing into subfolders. It adds to metroItemsList directly, so it must run on the UI
     ''' thread.
     ''' </summary>
-    Private Sub BackupDirectory(ByVal sDir As String, ByVal foundRootName As String, ByVal daysMore As Integer)
+    Private Sub BackupDirectory(ByVal sDir As String, ByVal targetDir As String, ByVal daysBack As Integer)
 
         Dim sourceAccessDate As Decimal
-        Dim sourceAccessDateMinusTen As Decimal
-        Dim sourceAccessDateAddTen As Decimal
+        Dim sourceAccessDateLower As Decimal
+        Dim sourceAccessDateUpper As Decimal
         Dim destinationAccessDate As Decimal
-        Dim destinationAccessDateMinusTen As Decimal
-        Dim destinationAccessDateAddTen As Decimal
+        Dim destinationAccessDateLower As Decimal
+        Dim destinationAccessDateUpper As Decimal
         Dim daysCreated As Integer
         Dim sourceCreationDate As Decimal
-        Dim sourceCreationDateMinusTen As Decimal
-        Dim sourceCreationDateAddTen As Decimal
+        Dim sourceCreationDateLower As Decimal
+        Dim sourceCreationDateUpper As Decimal
         Dim destinationCreationDate As Decimal
-        Dim destinationCreationDateMinusTen As Decimal
-        Dim destinationCreationDateAddTen As Decimal
+        Dim destinationCreationDateLower As Decimal
+        Dim destinationCreationDateUpper As Decimal
         Dim daysModified As Integer
         Dim sourceWriteDate As Decimal
-        Dim sourceWriteDateMinusTen As Decimal
-        Dim sourceWriteDateAddTen As Decimal
+        Dim sourceWriteDateLower As Decimal
+        Dim sourceWriteDateUpper As Decimal
         Dim destinationWriteDate As Decimal
-        Dim destinationWriteDateMinusTen As Decimal
-        Dim destinationWriteDateAddTen As Decimal
-        Dim daysLargest As Integer
+        Dim destinationWriteDateLower As Decimal
+        Dim destinationWriteDateUpper As Decimal
+        Dim fileAgeDays As Integer
 
         Dim sourceDirectory As IO.DirectoryInfo = My.Computer.FileSystem.GetDirectoryInfo(sDir)
 
         If (sourceDirectory.Attributes And FileAttributes.Directory) = FileAttributes.Directory Then
             ' Runs at every level of the recursion, so missing destination folders are created
             ' top-down before their files are copied.
-            If Not (My.Computer.FileSystem.DirectoryExists(foundRootName) = True) Then 'some directories might exist and others don't
-                My.Computer.FileSystem.CreateDirectory(foundRootName)
+            If Not (My.Computer.FileSystem.DirectoryExists(targetDir) = True) Then 'some directories might exist and others don't
+                My.Computer.FileSystem.CreateDirectory(targetDir)
                 metroItemsList.Items.Add(String.Empty)
-                metroItemsList.Items.Add(CStr("Copiado directorio vacío: " & foundRootName))
+                metroItemsList.Items.Add("Copiado directorio vacío: " & targetDir)
             Else
                 metroItemsList.Items.Add(String.Empty)
-                metroItemsList.Items.Add(CStr("Directorio existente: " & foundRootName))
+                metroItemsList.Items.Add("Directorio existente: " & targetDir)
             End If
         End If
 
@@ -64,87 +64,86 @@ Partial Public Class AutoUSBBackup
         Dim fileSystemInfos As FileSystemInfo() = sourceDirectory.GetFileSystemInfos
         For index As Integer = 0 To fileSystemInfos.Count - 1
 
-            Dim currentFile As String = My.Computer.FileSystem.CombinePath(foundRootName, fileSystemInfos(index).Name) 'Destination
-            Dim copyFolderDeeper As Boolean = True
+            Dim targetFile As String = My.Computer.FileSystem.CombinePath(targetDir, fileSystemInfos(index).Name) 'Destination
+            Dim keepDestination As Boolean = True
 
             ' 30 masks Hidden (2), System (4), bit 8 and Directory (16). Only entries with none of
             ' these bits are cast to FileInfo below, so the cast never meets a directory.
             If (fileSystemInfos(index).Attributes And 30) = 0 Then 'not hidden, system or a directory
 
                 Dim backupFile As FileInfo = CType(fileSystemInfos(index), FileInfo) 'Source
-                Dim destinationFile As New IO.FileInfo(currentFile)
+                Dim destinationFile As New IO.FileInfo(targetFile)
 
                 ' DateDiff with Day counts calendar-day boundaries, so a file written just before
                 ' midnight is 1 day old a minute later.
                 daysCreated = CInt(DateDiff(DateInterval.Day, backupFile.CreationTime, Now))
                 daysModified = CInt(DateDiff(DateInterval.Day, backupFile.LastWriteTime, Now))
                 ' The smaller age wins. A file created 40 days ago and modified 2 days ago gives
-                ' 2, so a file qualifies if either date is within daysMore.
-                daysLargest = Math.Min(daysCreated, daysModified)
+                ' 2, so a file qualifies if either date is within daysBack.
+                fileAgeDays = Math.Min(daysCreated, daysModified)
 
-                If daysLargest <= daysMore Then
+                If fileAgeDays <= daysBack Then
                     ' Counts only files young enough to be considered, not every file visited.
                     FilesScanned += 1
-                    ' False here means "copy this file". Branches that set it back to True leave
-                    ' the destination untouched.
-                    copyFolderDeeper = False
+                    ' Branches that set it to True leave the destination untouched.
+                    keepDestination = False
 
                     sourceWriteDate = CDec(backupFile.LastWriteTime.ToOADate)
                     sourceAccessDate = CDec(backupFile.LastAccessTime.ToOADate)
                     sourceCreationDate = CDec(backupFile.CreationTime.ToOADate)
                     ' 0.001 of an OA day is 86.4 seconds, so write times within that margin of
                     ' each other fall outside the older and newer branches.
-                    sourceWriteDateAddTen = CDec(sourceWriteDate + 0.001)
-                    sourceAccessDateAddTen = CDec(sourceAccessDate + 0.001)
-                    sourceCreationDateAddTen = CDec(sourceCreationDate + 0.001)
-                    sourceWriteDateMinusTen = CDec(sourceWriteDate - 0.001)
-                    sourceAccessDateMinusTen = CDec(sourceAccessDate - 0.001)
-                    sourceCreationDateMinusTen = CDec(sourceCreationDate - 0.001)
+                    sourceWriteDateUpper = CDec(sourceWriteDate + 0.001)
+                    sourceAccessDateUpper = CDec(sourceAccessDate + 0.001)
+                    sourceCreationDateUpper = CDec(sourceCreationDate + 0.001)
+                    sourceWriteDateLower = CDec(sourceWriteDate - 0.001)
+                    sourceAccessDateLower = CDec(sourceAccessDate - 0.001)
+                    sourceCreationDateLower = CDec(sourceCreationDate - 0.001)
 
                     ' For a destination that does not exist, FileInfo reports a placeholder time
                     ' far before the OA epoch, so its OA value is negative.
                     destinationWriteDate = CDec(destinationFile.LastWriteTime.ToOADate)
                     destinationAccessDate = CDec(destinationFile.LastAccessTime.ToOADate)
                     destinationCreationDate = CDec(destinationFile.CreationTime.ToOADate)
-                    destinationWriteDateAddTen = CDec(destinationWriteDate + 0.001)
-                    destinationAccessDateAddTen = CDec(destinationAccessDate + 0.001)
-                    destinationCreationDateAddTen = CDec(destinationCreationDate + 0.001)
-                    destinationWriteDateMinusTen = CDec(destinationWriteDate - 0.001)
-                    destinationAccessDateMinusTen = CDec(destinationAccessDate - 0.001)
-                    destinationCreationDateMinusTen = CDec(destinationCreationDate - 0.001)
+                    destinationWriteDateUpper = CDec(destinationWriteDate + 0.001)
+                    destinationAccessDateUpper = CDec(destinationAccessDate + 0.001)
+                    destinationCreationDateUpper = CDec(destinationCreationDate + 0.001)
+                    destinationWriteDateLower = CDec(destinationWriteDate - 0.001)
+                    destinationAccessDateLower = CDec(destinationAccessDate - 0.001)
+                    destinationCreationDateLower = CDec(destinationCreationDate - 0.001)
 
                     ' A negative write date, as for a missing destination, is counted in
                     ' InvalidDateCount and the file is still copied.
                     If destinationWriteDate < 0 Then
                         metroItemsList.Items.Add(String.Concat("Sin fecha de creación, error de metadata (file.creationtime): ", destinationFile.FullName))
                         metroItemsList.SelectedIndex = metroItemsList.Items.Count - 1
-                        copyFolderDeeper = False
+                        keepDestination = False
                         InvalidDateCount += 1
-                    ElseIf destinationWriteDate < sourceWriteDateMinusTen Then
+                    ElseIf destinationWriteDate < sourceWriteDateLower Then
                         metroItemsList.Items.Add(String.Concat("Fecha de creación menor, sobrescrito: ", destinationFile.FullName))
                         metroItemsList.SelectedIndex = metroItemsList.Items.Count - 1
-                        copyFolderDeeper = False
+                        keepDestination = False
                         OlderCount += 1
-                    ElseIf (destinationWriteDate < sourceWriteDateAddTen And destinationWriteDate > sourceAccessDateMinusTen) Then
+                    ElseIf (destinationWriteDate < sourceWriteDateUpper And destinationWriteDate > sourceAccessDateLower) Then
                         metroItemsList.Items.Add(String.Concat("Fecha de creación correcta existente, fichero OK: ", destinationFile.FullName))
                         metroItemsList.SelectedIndex = metroItemsList.Items.Count - 1
-                        copyFolderDeeper = True
+                        keepDestination = True
                         UnchangedCount += 1
-                    ElseIf (destinationWriteDate > sourceWriteDateAddTen) Then
+                    ElseIf (destinationWriteDate > sourceWriteDateUpper) Then
                         metroItemsList.Items.Add(String.Concat("Fecha de creación mayor, sobrescrito: ", destinationFile.FullName))
                         metroItemsList.SelectedIndex = metroItemsList.Items.Count - 1
-                        copyFolderDeeper = True
+                        keepDestination = True
                         NewerCount += 1
                     Else
                         metroItemsList.Items.Add(String.Concat("Fecha de creación correcta existente, fichero OK: ", destinationFile.FullName))
                         metroItemsList.SelectedIndex = metroItemsList.Items.Count - 1
-                        copyFolderDeeper = True
+                        keepDestination = True
                         UnchangedCount += 1
                     End If
 
-                    If copyFolderDeeper = False Then
+                    If keepDestination = False Then
                         Try
-                            My.Computer.FileSystem.CopyFile(fileSystemInfos(index).FullName, currentFile, True)
+                            My.Computer.FileSystem.CopyFile(fileSystemInfos(index).FullName, targetFile, True)
                             ' Both times are set from source values read before the copy, so the
                             ' next scan compares equal write dates. Last access time is not
                             ' restored.
@@ -152,7 +151,7 @@ Partial Public Class AutoUSBBackup
                             destinationFile.LastWriteTime = Date.FromOADate(sourceWriteDate)
                             metroItemsList.Items.Add(String.Concat("Fichero copiado: ", destinationFile.FullName))
                             metroItemsList.SelectedIndex = metroItemsList.Items.Count - 1
-                        Catch generatedExceptionName As Exception
+                        Catch ex As Exception
                             metroItemsList.Items.Add(String.Concat("No se ha copiado el fichero, probablemente debido a un error de permiso: ", destinationFile.FullName))
                             metroItemsList.SelectedIndex = metroItemsList.Items.Count - 1
                             ErrorCount += 1
@@ -162,7 +161,7 @@ Partial Public Class AutoUSBBackup
 
             ElseIf ((fileSystemInfos(index).Attributes And FileAttributes.Hidden) <> FileAttributes.Hidden) Then 'we reach the folder and Add the Folder
                 Try
-                    BackupDirectory(fileSystemInfos(index).FullName, currentFile, daysMore) 'Creates the next folder to Copy
+                    BackupDirectory(fileSystemInfos(index).FullName, targetFile, daysBack) 'Creates the next folder to Copy
                 Catch ex As Exception
                     metroItemsList.Items.Add(fileSystemInfos(index).FullName)
                     ErrorCount += 1
@@ -239,19 +238,19 @@ Partial Public Class AutoUSBBackup
     ''' The last character is a command code from 1 to 5, and the rest of the string is the text for
     ''' codes that show one. Other endings do nothing.
     ''' </summary>
-    Private Sub HandleStatusMessage(ByVal MessageTextIndex As String)
-        Dim strText As String = Microsoft.VisualBasic.Right(MessageTextIndex, 1)
-        If strText = CStr(1) Then
+    Private Sub HandleStatusMessage(ByVal message As String)
+        Dim code As String = Microsoft.VisualBasic.Right(message, 1)
+        If code = "1" Then
             ' Left is reached only after the last character matched, so Length - 1 is never
             ' negative.
-            metroPanelEntry.Text = Microsoft.VisualBasic.Left(MessageTextIndex, MessageTextIndex.Length - 1)
+            metroPanelEntry.Text = Microsoft.VisualBasic.Left(message, message.Length - 1)
             ' The grid needs at least 21 rows or this throws.
             metroDataGridView1.Rows(20).Cells("LetraUnidad").Value = USBDriveLetter
-        ElseIf strText = CStr(2) Then
-            ShowStatusMessage(Microsoft.VisualBasic.Left(MessageTextIndex, MessageTextIndex.Length - 1), "PeopleOK")
-        ElseIf strText = CStr(3) Then
-            ShowStatusMessage(Microsoft.VisualBasic.Left(MessageTextIndex, MessageTextIndex.Length - 1), "PeopleDoubt")
-        ElseIf strText = CStr(4) Then
+        ElseIf code = "2" Then
+            ShowStatusMessage(Microsoft.VisualBasic.Left(message, message.Length - 1), "PeopleOK")
+        ElseIf code = "3" Then
+            ShowStatusMessage(Microsoft.VisualBasic.Left(message, message.Length - 1), "PeopleDoubt")
+        ElseIf code = "4" Then
 
             ' With no copy errors the log and panels are hidden and the Metro buttons come back.
             ' Otherwise the window returns to its saved size and the log stays shown on a salmon
@@ -279,7 +278,7 @@ Partial Public Class AutoUSBBackup
             End If
             ' Re-enables the timer that HandleUiCommand codes 2 and 9 switch off.
             TimerDriveNotInserted.Enabled = True
-        ElseIf strText = CStr(5) Then
+        ElseIf code = "5" Then
             metroDataGridView1.Rows(20).Cells("LetraUnidad").Value = "Unidad no conectada"
         End If
     End Sub
@@ -339,29 +338,27 @@ Partial Public Class AutoUSBBackup
         'USB Unplugged Event
         If targetInstance.ClassPath.ClassName = "__InstanceDeletionEvent" Then
             If mboProperty("DriveType") = "2" Then
-                If mboProperty("DriveType") = "2" Then
-                    Invoke(postMessage, "$ Has retirado el dispositivo")
-                    Invoke(postMessage, "$ Por favor, no extraiga el dispositivo sin realizar antes la copia de seguridad de sus ficheros")
-                    Invoke(Sub()
-                               ' The balloon tip is shown, for 3000 ms, only while the window is minimized.
-                               If Me.WindowState <> FormWindowState.Minimized Then
-                                   MetroBalloonTip1.Visible = False
-                               Else
-                                   MetroBalloonTip1.Visible = False
-                                   ShowStatusMessage("\PeopleBackup", "Photos")
-                                   MetroBalloonTip1.Visible = True
-                                   MetroBalloonTip1.ShowBalloonTip(3000)
-                               End If
-                               Invoke(postMessage, "DriveStatus")
+                Invoke(postMessage, "$ Has retirado el dispositivo")
+                Invoke(postMessage, "$ Por favor, no extraiga el dispositivo sin realizar antes la copia de seguridad de sus ficheros")
+                Invoke(Sub()
+                           ' The balloon tip is shown, for 3000 ms, only while the window is minimized.
+                           If Me.WindowState <> FormWindowState.Minimized Then
+                               MetroBalloonTip1.Visible = False
+                           Else
+                               MetroBalloonTip1.Visible = False
+                               ShowStatusMessage("\PeopleBackup", "Photos")
+                               MetroBalloonTip1.Visible = True
+                               MetroBalloonTip1.ShowBalloonTip(3000)
+                           End If
+                           Invoke(postMessage, "DriveStatus")
 
-                               UpdateDataGridViewMsg()
-                               driveListView.Clear()
-                               LayoutTextBoxes()
-                               For Each ctrl As Control In Me.Controls
-                                   ctrl.Enabled = True
-                               Next
-                           End Sub)
-                End If
+                           UpdateDataGridViewMsg()
+                           driveListView.Clear()
+                           LayoutTextBoxes()
+                           For Each ctrl As Control In Me.Controls
+                               ctrl.Enabled = True
+                           Next
+                       End Sub)
                 Invoke(postMessage, "DriveNotConnected")
             End If
             Invoke(New MethodInvoker(AddressOf UpdateDriveList))
@@ -372,13 +369,13 @@ Partial Public Class AutoUSBBackup
     ''' Code 1 shows a status line, 2 a message box, and 3 re-enables the Metro buttons. Other
     ''' endings do nothing.
     ''' </summary>
-    Private Sub HandleMessage(ByVal MessageText As String)
-        Dim strText As String = Microsoft.VisualBasic.Right(MessageText, 1)
-        If strText = CStr(1) Then
-            ShowStatusMessage(Microsoft.VisualBasic.Left(MessageText, MessageText.Length - 1), "PeopleOK")
-        ElseIf strText = CStr(2) Then
-            MsgBox(Microsoft.VisualBasic.Left(MessageText, MessageText.Length - 1))
-        ElseIf strText = CStr(3) Then
+    Private Sub HandleMessage(ByVal message As String)
+        Dim code As String = Microsoft.VisualBasic.Right(message, 1)
+        If code = "1" Then
+            ShowStatusMessage(Microsoft.VisualBasic.Left(message, message.Length - 1), "PeopleOK")
+        ElseIf code = "2" Then
+            MsgBox(Microsoft.VisualBasic.Left(message, message.Length - 1))
+        ElseIf code = "3" Then
             For Each ctrl As Control In Me.Controls
                 If TypeOf ctrl Is Button AndAlso ctrl.Name.Contains("Metro") = True Then
                     CType(ctrl, Button).Enabled = True
@@ -420,16 +417,16 @@ Partial Public Class AutoUSBBackup
     ''' The last character selects a code from 0 to 9, and the text before it is used where a
     ''' message is shown.
     ''' </summary>
-    Private Sub HandleUiCommand(ByVal MessageText As String)
-        Dim strText As String = Microsoft.VisualBasic.Right(MessageText, 1)
+    Private Sub HandleUiCommand(ByVal message As String)
+        Dim code As String = Microsoft.VisualBasic.Right(message, 1)
 
-        If strText = CStr(0) Then
+        If code = "0" Then
             metroItemsList.Items.Add(String.Empty)
-        ElseIf strText = CStr(1) Then
-            metroItemsList.Items.Add(Microsoft.VisualBasic.Left(MessageText, MessageText.Length - 1))
+        ElseIf code = "1" Then
+            metroItemsList.Items.Add(Microsoft.VisualBasic.Left(message, message.Length - 1))
             metroItemsList.SelectedIndex = metroItemsList.Items.Count - 1
 
-        ElseIf strText = CStr(2) Then
+        ElseIf code = "2" Then
             ' Code 2 prepares a scan. The log covers the grid on a yellow background, Metro
             ' buttons are disabled, and the drive-not-inserted timer stops until
             ' HandleStatusMessage code 4 restarts it.
@@ -461,30 +458,30 @@ Partial Public Class AutoUSBBackup
             TimerForWarningBegin.Enabled = True
             TimerDriveNotInserted.Enabled = False
 
-        ElseIf strText = CStr(3) Then
-            ShowStatusMessage(Microsoft.VisualBasic.Left(MessageText, MessageText.Length - 1), "PeopleOK")
+        ElseIf code = "3" Then
+            ShowStatusMessage(Microsoft.VisualBasic.Left(message, message.Length - 1), "PeopleOK")
 
-        ElseIf strText = CStr(4) Then
+        ElseIf code = "4" Then
             ' Needs at least 8 items. With 8 the index is -1 and clears the selection, and with
             ' fewer it throws.
             metroItemsList.SelectedIndex = metroItemsList.Items.Count - 9
 
-        ElseIf strText = CStr(5) Then
+        ElseIf code = "5" Then
             metroWarningPanel.Enabled = True
             metroPicturesPanel.Enabled = False
 
-        ElseIf strText = CStr(6) Then
+        ElseIf code = "6" Then
 
             ' Green replaces the yellow set by code 2.
             metroItemsList.BackColor = Color.LightGreen
             LoadSettings()
-        ElseIf strText = CStr(7) Then
-            ShowStatusMessage(Microsoft.VisualBasic.Left(MessageText, MessageText.Length - 1), "PeopleDeletedOk")
+        ElseIf code = "7" Then
+            ShowStatusMessage(Microsoft.VisualBasic.Left(message, message.Length - 1), "PeopleDeletedOk")
             ShowStatusMessage("PeopleNotDeleted", "PeopleDoubt")
             TimerDisplayWarningText.Stop()
-        ElseIf strText = CStr(8) Then
-            ShowStatusMessage(Microsoft.VisualBasic.Left(MessageText, MessageText.Length - 1), "PeopleDoubt")
-        ElseIf strText = CStr(9) Then
+        ElseIf code = "8" Then
+            ShowStatusMessage(Microsoft.VisualBasic.Left(message, message.Length - 1), "PeopleDoubt")
+        ElseIf code = "9" Then
             For Each ctrl As Control In Me.Controls
                 If TypeOf ctrl Is Button AndAlso ctrl.Name.Contains("Metro") = True Then
                     CType(ctrl, Button).Enabled = False

@@ -23,31 +23,31 @@ Partial Public Class AutoUSBBackup
 
         Dim CurrentSelection_Column As Integer
         Dim CurrentSelection_Row As Integer
-        Dim Redorange As Boolean
+        Dim unsavedEdit As Boolean
         CurrentSelection_Column = e.ColumnIndex
         CurrentSelection_Row = e.RowIndex
 
-        Redorange = False
+        unsavedEdit = False
 
         ' Columns 1 and 7 on rows 0 to 19, column 2 from row 8 down, and columns 3 and 9 on rows 8
         ' to 19 count as unsaved edits. Column 7 on row 20 is excluded by the check below.
         If (CurrentSelection_Column = 1 Or CurrentSelection_Column = 7) And CurrentSelection_Row < 20 Then
-            Redorange = True
+            unsavedEdit = True
         End If
 
         If CurrentSelection_Column = 2 And CurrentSelection_Row > 7 Then
-            Redorange = True
+            unsavedEdit = True
         End If
 
         If (CurrentSelection_Column = 3 Or CurrentSelection_Column = 9) And (CurrentSelection_Row > 7 And CurrentSelection_Row < 20) Then
-            Redorange = True
+            unsavedEdit = True
         End If
 
         If CurrentSelection_Column = 7 And CurrentSelection_Row = 20 Then
-            Redorange = False
+            unsavedEdit = False
         End If
 
-        If Redorange = True Then
+        If unsavedEdit = True Then
             ApplyChangesButton.BackColor = Color.LightSalmon
             'Message: you have changed a value field on this table.
             ShowStatusMessage("Changes have been made but not yet saved!", "AutoUSBBackup")
@@ -57,20 +57,20 @@ Partial Public Class AutoUSBBackup
         ' list instead.
         If CurrentSelection_Column = 3 And CurrentSelection_Row > 7 And CurrentSelection_Row < 20 Then
             'Select backup source button
-            Dim OBJ_BROWSE As Object
-            OBJ_BROWSE = USBBackupLocations.Rows(CurrentSelection_Row).Cells("BackupLocation").Value
-            OBJ_BROWSE = PickFolder(OBJ_BROWSE)
+            Dim pickedPath As Object
+            pickedPath = USBBackupLocations.Rows(CurrentSelection_Row).Cells("BackupLocation").Value
+            pickedPath = PickFolder(pickedPath)
             ' PickFolder returns this literal on any result other than OK. The cell is then left
             ' unchanged.
-            If OBJ_BROWSE = "Canceled" Then
+            If pickedPath = "Canceled" Then
                 Exit Sub
             End If
             ' Results shorter than 2 characters are stored as empty. On save, RefreshBackupList
             ' replaces anything under 4 characters with the placeholder text.
-            If OBJ_BROWSE.Trim.Length < 2 And CurrentSelection_Row > -1 Then
-                OBJ_BROWSE = String.Empty
+            If pickedPath.Trim.Length < 2 And CurrentSelection_Row > -1 Then
+                pickedPath = String.Empty
             End If
-            USBBackupLocations.Rows(CurrentSelection_Row).Cells("BackupLocation").Value = OBJ_BROWSE
+            USBBackupLocations.Rows(CurrentSelection_Row).Cells("BackupLocation").Value = pickedPath
             ' The existence status stays "Unknown" until ValidateBackupPaths runs on save.
             USBBackupLocations.Rows(CurrentSelection_Row).Cells("BackupLocationExists").Value = "Unknown"
 
@@ -107,10 +107,7 @@ Partial Public Class AutoUSBBackup
         FolderBrowserDialog1.SelectedPath = DefaultSourcePath
         FolderBrowserDialog1.ShowNewFolderButton = False
 
-        Dim DialogResult As DialogResult
-        DialogResult = FolderBrowserDialog1.ShowDialog
-
-        If DialogResult = Windows.Forms.DialogResult.OK Then
+        If FolderBrowserDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
             Return FolderBrowserDialog1.SelectedPath
         Else
             Return "Canceled"
@@ -287,10 +284,10 @@ Partial Public Class AutoUSBBackup
         StatusTextBox.Refresh()
 
         Dim counter As Integer
-        Dim DirectoryAttributes As String
-        Dim Required_Directory_Size_in_MB As Long
+        Dim sizeText As String
+        Dim filteredSizeMB As Long
         Dim PartialSpaceNeeded As Long
-        Dim Partial_Directory_Size_in_MB As Long
+        Dim fullSizeMB As Long
         Dim TotalSpaceNeeded As Long
         Dim Daysback As Integer
 
@@ -318,39 +315,39 @@ Partial Public Class AutoUSBBackup
                 End Select
 
                 'Just count filtered
-                Required_Directory_Size_in_MB = CLng(DirectorySize(BackupDirectoryPath, Daysback) / 1024 / 1024)
+                filteredSizeMB = CLng(DirectorySize(BackupDirectoryPath, Daysback) / 1024 / 1024)
                 'Full not filtered.
-                Partial_Directory_Size_in_MB = CLng(DirectorySize(BackupDirectoryPath) / 1024 / 1024)
-                DirectoryAttributes = Required_Directory_Size_in_MB
+                fullSizeMB = CLng(DirectorySize(BackupDirectoryPath) / 1024 / 1024)
+                sizeText = filteredSizeMB
 
-                If Required_Directory_Size_in_MB < 0 Or USBBackupLocations.Rows(counter).Cells("BackupPercent").Value = False Then
-                    DirectoryAttributes = "Unknown"
-                ElseIf Required_Directory_Size_in_MB < 1 Then
+                If filteredSizeMB < 0 Or USBBackupLocations.Rows(counter).Cells("BackupPercent").Value = False Then
+                    sizeText = "Unknown"
+                ElseIf filteredSizeMB < 1 Then
                     'We got bytes if we don't get rid of in MB then output <1MB
-                    DirectoryAttributes = "<1MB "
+                    sizeText = "<1MB "
                 End If
 
-                USBBackupLocations.Rows(counter).Cells("BackupSize").Value = DirectoryAttributes
+                USBBackupLocations.Rows(counter).Cells("BackupSize").Value = sizeText
 
-                If Required_Directory_Size_in_MB > 0 Then
+                If filteredSizeMB > 0 Then
                     'Add to full size
-                    TotalSpaceNeeded = TotalSpaceNeeded + Required_Directory_Size_in_MB
+                    TotalSpaceNeeded = TotalSpaceNeeded + filteredSizeMB
                 End If
                 'Only if enabled, then add to needed space if we enable it.
-                If USBBackupLocations.Rows(counter).Cells("Enabled").Value And Required_Directory_Size_in_MB > 0 Then
-                    PartialSpaceNeeded = PartialSpaceNeeded + Required_Directory_Size_in_MB
+                If USBBackupLocations.Rows(counter).Cells("Enabled").Value And filteredSizeMB > 0 Then
+                    PartialSpaceNeeded = PartialSpaceNeeded + filteredSizeMB
                 End If
 
-                DirectoryAttributes = Partial_Directory_Size_in_MB
+                sizeText = fullSizeMB
 
-                If Partial_Directory_Size_in_MB < 0 Or USBBackupLocations.Rows(counter).Cells("BackupPercent").Value = False Then
-                    DirectoryAttributes = "Unknown"
-                ElseIf Partial_Directory_Size_in_MB < 1 Then
+                If fullSizeMB < 0 Or USBBackupLocations.Rows(counter).Cells("BackupPercent").Value = False Then
+                    sizeText = "Unknown"
+                ElseIf fullSizeMB < 1 Then
                     'We got bytes if we don't get rid of in MB then output <1MB
-                    DirectoryAttributes = "<1MB "
+                    sizeText = "<1MB "
                 End If
 
-                USBBackupLocations.Rows(counter).Cells("Total_Size_for_Direcotry").Value = DirectoryAttributes
+                USBBackupLocations.Rows(counter).Cells("Total_Size_for_Direcotry").Value = sizeText
 
             Else
                 USBBackupLocations.Rows(counter).Cells("BackupSize").Value = "Unknown"
@@ -396,19 +393,15 @@ Partial Public Class AutoUSBBackup
         Try
             For Each diSub In di.GetDirectories()
                 If ((diSub.Attributes) And (FileAttributes.Hidden Or FileAttributes.System)) = 0 Then
-                    Dim DirectorySize_dirySize As Long
-
                     ' The subfolder's total is already filtered file by file, so it is added
                     ' whatever the subfolder's own LastWriteTime is.
-                    DirectorySize_dirySize = DirectorySize(diSub.FullName, DaysToBackup)
-
-                    d = d + DirectorySize_dirySize
+                    d = d + DirectorySize(diSub.FullName, DaysToBackup)
                 End If
             Next
         Catch
         End Try
 
-        Return (d)
+        Return d
 
     End Function
 
@@ -524,12 +517,10 @@ Partial Public Class AutoUSBBackup
         If MessageBox.Show("Are you sure you want to save the path field and skip the manual selector for backup paths?", "Confirm change", MessageBoxButtons.OKCancel) = System.Windows.Forms.DialogResult.Cancel Then
             ShowStatusMessage("Changes have not been saved", "AutoUSBBackup")
         Else
-            Dim checknumber As Integer
-            Dim CheckForNumber As Integer = 0
             ' The last grid row is not checked. One non-numeric days value stops the save before
             ' anything is written.
-            For checknumber = CheckForNumber To USBBackupLocations.RowCount() - 2
-                If IsNumeric(USBBackupLocations.Rows(checknumber).Cells("Progress").Value) = False Then
+            For row As Integer = 0 To USBBackupLocations.RowCount() - 2
+                If IsNumeric(USBBackupLocations.Rows(row).Cells("Progress").Value) = False Then
                     MsgBox("At least one backup date (in backup cycle) was not a numeric value. Please check it and re-select or re-type (number of days).")
                     Exit Sub
                 End If
@@ -561,17 +552,16 @@ Partial Public Class AutoUSBBackup
         _driveVolumeNames.Clear()
         _driveTypes.Clear()
 
-        Dim DenyNewBackupPath As String
+        Dim programRoot As String
         ' The drive the program runs from is never offered as a backup target.
-        DenyNewBackupPath = System.IO.Path.GetPathRoot(My.Application.Info.DirectoryPath)
+        programRoot = System.IO.Path.GetPathRoot(My.Application.Info.DirectoryPath)
 
-        Dim d As DriveInfo, mydrives As DriveInfo
+        Dim d As DriveInfo
 
         Try
             For Each d In DriveInfo.GetDrives()
 
-                If (d.DriveType = DriveType.Removable Or d.DriveType = DriveType.Fixed) And Not (d.Name.ToString = DenyNewBackupPath) Then
-                    mydrives = d
+                If (d.DriveType = DriveType.Removable Or d.DriveType = DriveType.Fixed) And Not (d.Name.ToString = programRoot) Then
                     ' Drives that are not ready are skipped entirely, so they add to none of the
                     ' four lists.
                     If d.IsReady = True Then
@@ -645,13 +635,13 @@ Partial Public Class AutoUSBBackup
 
         If AwaitingDriveChoice = True Then
             AwaitingDriveChoice = False
-            Dim Previous_Option As Integer
-            Previous_Option = SelectTool.SelectedIndex
+            Dim choice As Integer
+            choice = SelectTool.SelectedIndex
             ' Index 0, 1 or -1 means a header, the blank line or no selection was picked.
-            If Previous_Option > 1 Then
+            If choice > 1 Then
                 ' The first two characters of an item such as "E: (Label (Removable)" are the
                 ' drive letter.
-                Me.USBDriveLetter = SelectTool.Items.Item(Previous_Option).ToString.Substring(0, 2)
+                Me.USBDriveLetter = SelectTool.Items.Item(choice).ToString.Substring(0, 2)
                 Me.USBDriveName = _driveVolumeNames(_driveRoots.IndexOf(USBDriveLetter))
                 USBSystem_Info.Text = "USB Detected: " + USBDriveLetter
                 USBBackupLocations.Rows(20).Cells("BackupLocation").Value = USBDriveLetter

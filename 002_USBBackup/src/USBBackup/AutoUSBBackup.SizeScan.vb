@@ -64,18 +64,17 @@ Partial Public Class AutoUSBBackup
 #Region "Status Messages"
     Private Sub ShowStatusMessage(ByVal message As Object, ByVal target As Object)
 
-        Dim status As Object = target
         ' The target value picks the control; a target that matches none of the four is ignored.
-        If status = StringTable.bz(769366627) Then
+        If target = StringTable.bz(769366627) Then
             rtxFileStatus.Clear()
             rtxFileStatus.SelectionAlignment = HorizontalAlignment.Center
             ' Alignment is set after Clear so it applies to the text inserted here.
             rtxFileStatus.SelectedText = message
-        ElseIf status = StringTable.bz(769363682) Then
+        ElseIf target = StringTable.bz(769363682) Then
             rtxFolderName.Clear()
             rtxFolderName.SelectionAlignment = HorizontalAlignment.Center
             rtxFolderName.SelectedText = message
-        ElseIf status = StringTable.bz(769364102) Then
+        ElseIf target = StringTable.bz(769364102) Then
             ' Stop before Start restarts the countdown, because Start on a running timer does not
             ' reset it.
             tmrStatusRevert.Stop()
@@ -84,7 +83,7 @@ Partial Public Class AutoUSBBackup
             rtxStatus.Clear()
             rtxStatus.SelectionAlignment = HorizontalAlignment.Left
             rtxStatus.SelectedText = message
-        ElseIf status = StringTable.bz(769363690) Then
+        ElseIf target = StringTable.bz(769363690) Then
             ' This target stops the timer so the message stays until replaced.
             tmrStatusRevert.Stop()
             rtxStatus.Clear()
@@ -99,9 +98,6 @@ Partial Public Class AutoUSBBackup
 
     Private Sub OnGridMouseDown(ByVal sender As Object, ByVal e As MouseEventArgs) Handles dgvFileDirectory.MouseDown
         Dim hti As DataGridView.HitTestInfo
-        Dim originalFont As Font
-        originalFont = New Font(dgvFileDirectory.DefaultCellStyle.Font,
-                                                        FontStyle.Regular)
         hti = dgvFileDirectory.HitTest(e.X, e.Y)
         ' Row 20 is the totals row and gets its own help text in most columns.
         If hti.Type = DataGridViewHitTestType.Cell Then
@@ -168,17 +164,12 @@ Partial Public Class AutoUSBBackup
                         ShowStatusMessage(StringTable.bz(769374832), StringTable.bz(769363682))
             End Select
         End If
-        originalFont.Dispose()
     End Sub
 
     Private Sub OnGridCellClick(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles dgvFileDirectory.CellClick
         dgvFileDirectory.SelectionMode = DataGridViewSelectionMode.CellSelect
-        Dim originalFont As Font
-        originalFont = New Font(dgvFileDirectory.DefaultCellStyle.Font,
-                                                        FontStyle.Regular)
         ' Header clicks have index -1, so only a click on a real cell clears the folder text.
         If e.ColumnIndex > -1 AndAlso e.RowIndex > -1 Then rtxFolderName.Clear()
-        originalFont.Dispose()
     End Sub
 
     Private Sub OnClearRegistryClick(ByVal sender As Object, ByVal e As EventArgs) Handles mnuClearRegistry.Click
@@ -246,7 +237,6 @@ Partial Public Class AutoUSBBackup
     Public Function DirectorySizeBackground(ByVal sPath As String, Optional ByVal DaysToBackup As Integer = 0) As Long
         Dim dirInfo As New DirectoryInfo(sPath)
         Dim lngDirSize As Long
-        Dim lngTotalSubSize As Long
         Try
             ' A hidden or system file is never counted, and any error while listing files leaves
             ' the sum built up to that point.
@@ -272,8 +262,7 @@ Partial Public Class AutoUSBBackup
                 If (dirSubInfo.Attributes And (FileAttributes.Hidden Or FileAttributes.System)) = 0 Then
                     ' The subfolder's total is already filtered file by file, so it is added
                     ' whatever the subfolder's own dates are.
-                    lngTotalSubSize = DirectorySizeBackground(dirSubInfo.FullName, DaysToBackup)
-                    lngDirSize += lngTotalSubSize
+                    lngDirSize += DirectorySizeBackground(dirSubInfo.FullName, DaysToBackup)
                 End If
             Next
         Catch
@@ -313,8 +302,7 @@ Partial Public Class AutoUSBBackup
     Private Sub RunSizeScan(ByVal sender As Object, ByVal e As DoWorkEventArgs)
         ' Runs on the worker thread; only the folder scans run here, and every grid and text
         ' access is handed to the UI thread with Invoke.
-        Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
-        Dim totalDgvFileDirectorySizeMB, totalDgvFileFileDirectorySizeMB As Long
+        Dim newSizeSumMB, totalSizeSumMB As Long
         Invoke(Sub()
                    rtxStatus.Refresh()
                    ' First pass marks every checked row whose path is longer than two characters, so all
@@ -356,39 +344,39 @@ Partial Public Class AutoUSBBackup
                         Case 3
                         Case 4 : fullpath = My.Computer.FileSystem.SpecialDirectories.Desktop
                     End Select
-                    Dim dgvFileDirectorySizeMB, dgvFileFileDirectorySizeMB As Long
+                    Dim newSizeMB, totalSizeMB As Long
                     ' A flag of -1 set by ResetGridValues is not True, so such rows get -1 for
                     ' both sizes and show the placeholder text instead of a number.
                     If Invoke(Function() dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364865)).Value = True) Then
                         ' Bytes become MB as a Double and are rounded to Long, e.g. 786,432 bytes
                         ' = 0.75 MB becomes 1, while 524,288 bytes = 0.5 MB becomes 0.
-                        dgvFileDirectorySizeMB = _
+                        newSizeMB = _
                         (DirectorySizeBackground(fullpath, DaysToBackup) / 1024) / 1024
-                        dgvFileFileDirectorySizeMB = _
+                        totalSizeMB = _
                         (DirectorySizeBackground(fullpath) / 1024) / 1024
                     Else
-                        dgvFileDirectorySizeMB = -1
-                        dgvFileFileDirectorySizeMB = -1
+                        newSizeMB = -1
+                        totalSizeMB = -1
                     End If
                     Const sizeLimit As Integer = 1
                     ' Only values of at least one MB go into the totals, so rows shown with the
                     ' below-limit text add nothing to row 20.
                     Invoke(Sub()
-                               If dgvFileDirectorySizeMB < 0 Then
+                               If newSizeMB < 0 Then
                                    dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364655)).Value = StringTable.bz(769364910)
-                               ElseIf dgvFileDirectorySizeMB < sizeLimit Then
+                               ElseIf newSizeMB < sizeLimit Then
                                    dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364655)).Value = StringTable.bz(769362900)
                                Else
-                                   dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364655)).Value = dgvFileDirectorySizeMB
-                                   totalDgvFileDirectorySizeMB += dgvFileDirectorySizeMB
+                                   dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364655)).Value = newSizeMB
+                                   newSizeSumMB += newSizeMB
                                End If
-                               If dgvFileFileDirectorySizeMB < 0 Then
+                               If totalSizeMB < 0 Then
                                    dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364630)).Value = StringTable.bz(769364910)
-                               ElseIf dgvFileFileDirectorySizeMB < sizeLimit Then
+                               ElseIf totalSizeMB < sizeLimit Then
                                    dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364630)).Value = StringTable.bz(769362900)
                                Else
-                                   dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364630)).Value = dgvFileFileDirectorySizeMB
-                                   totalDgvFileFileDirectorySizeMB += dgvFileFileDirectorySizeMB
+                                   dgvFileDirectory.Rows(i).Cells(StringTable.bz(769364630)).Value = totalSizeMB
+                                   totalSizeSumMB += totalSizeMB
                                End If
                            End Sub)
                 End If
@@ -396,8 +384,8 @@ Partial Public Class AutoUSBBackup
         Next
         ' Row 20 holds the totals; after a cancel it gets the sums of the rows finished so far.
         Invoke(Sub()
-                   dgvFileDirectory.Rows(20).Cells(StringTable.bz(769364630)).Value = totalDgvFileFileDirectorySizeMB
-                   dgvFileDirectory.Rows(20).Cells(StringTable.bz(769364655)).Value = totalDgvFileDirectorySizeMB
+                   dgvFileDirectory.Rows(20).Cells(StringTable.bz(769364630)).Value = totalSizeSumMB
+                   dgvFileDirectory.Rows(20).Cells(StringTable.bz(769364655)).Value = newSizeSumMB
                End Sub)
     End Sub
 

@@ -32,7 +32,7 @@ Partial Public Class AutoUSBBackup
             If TypeOf (myctrls) Is RichTextBox And myctrls.Name.Substring(myctrls.Name.Length - 3, 1) = StringTable.bz(769364102) Then
                 Dim index As Integer = myctrls.Name.Substring(myctrls.Name.Length - 2)
                 ' This makes each box one pixel shorter than the checkbox.
-                myctrls.Height = (cbStartWindows.Height - 1) / 1
+                myctrls.Height = cbStartWindows.Height - 1
                 myctrls.Location = ComputeBoxLocation(index, myctrls.Name)
                 myctrls.BackColor = GridTheme.CellColors(10)
                 myctrls.Font = GridTheme.CellFonts(0)
@@ -50,8 +50,7 @@ Partial Public Class AutoUSBBackup
         ' The boxes step down by half the checkbox height. With height 20 and index 4, Y is
         ' rTips.Bottom + 2 + 40. Half-pixel results are rounded when converted for the Point.
         Dim boxY As Double = rTips.Bottom + 2 + (cbStartWindows.Height * index / 2)
-        Dim boxPoint As New Point(boxX, boxY)
-        Return boxPoint
+        Return New Point(boxX, boxY)
     End Function
 
     Private Sub PositionButtons()
@@ -287,11 +286,9 @@ Partial Public Class AutoUSBBackup
             ' a calendar date. Only then is the time shown. A run at 23:00 yesterday, viewed at
             ' 08:00 today, shows the date.
             If DateDiff(DateInterval.Day, lastDate, Now, vbSunday, FirstWeekOfYear.Jan1) < 1 And Now.DayOfWeek = lastDate.DayOfWeek Then
-                Dim timeText = lastDate.ToLongTimeString()
-                Return timeText
+                Return lastDate.ToLongTimeString()
             Else
-                Dim dateText = lastDate.ToShortDateString()
-                Return dateText
+                Return lastDate.ToShortDateString()
             End If
         End If
         ' Text that is not a date, including an empty value, is returned unchanged.
@@ -363,17 +360,15 @@ Partial Public Class AutoUSBBackup
                 ' drive folder collapse after de-duplication.
                 drivePaths.Add(IO.Path.GetDirectoryName(_deviceIds.Item(deviceIndex)))
             Next
-            Dim fillIndex As New Integer
             Dim uniquePaths = RemoveDuplicates(drivePaths)
 
             ' Six placeholders are appended so that copying the first three entries below never
             ' runs past the end, even when only one unique drive folder was found.
-            For fillIndex = 0 To 5
+            For fillIndex As Integer = 0 To 5
                 uniquePaths.Add(StringTable.bz(769365306))
             Next
 
-            Dim copyIndex As New Integer
-            For copyIndex = 0 To 2
+            For copyIndex As Integer = 0 To 2
                 _folderPaths.Add(uniquePaths(copyIndex))
             Next
 
