@@ -122,7 +122,7 @@ Partial Public Class AutoUSBBackup
 
         'Find all log-files in the log-folder
         Dim AppLogs As ArrayList = New ArrayList()
-        Dim LoggingList As ArrayList = New ArrayList
+        Dim expiredLogs As ArrayList = New ArrayList
         Try
 
             'If Log-file folder is non-existent, make folder
@@ -141,13 +141,13 @@ Partial Public Class AutoUSBBackup
             'If more than 18 logs: list the oldest logs for deletion
             If AppLogs.Count > 18 Then
                 For I = 19 To AppLogs.Count - 1
-                    LoggingList.Add(AppLogs.Item(I))
+                    expiredLogs.Add(AppLogs.Item(I))
                 Next
             End If
 
             'Delete all log-files which were listed above
-            For I = 0 To LoggingList.Count - 1
-                My.Computer.FileSystem.DeleteFile(CStr(LoggingList(I)))
+            For I = 0 To expiredLogs.Count - 1
+                My.Computer.FileSystem.DeleteFile(CStr(expiredLogs(I)))
             Next
 
             'Build the name of the new log-file from the current date

@@ -236,7 +236,7 @@ Partial Public Class AutoUSBBackup
             rTips.Rows(i).Cells(StringTable.bz(769364718)).Value = FormatDate(_lastRunDates(i))
             rTips.Rows(i).Cells(StringTable.bz(769364877)).Value = _rowSizes(i)
             If i > 4 And i < 8 Then
-                If CType(_rowPaths(i).ToString().Contains(StringTable.bz(769365046)), Boolean) And _enabledValues(i) = True Then
+                If _rowPaths(i).ToString().Contains(StringTable.bz(769365046)) And _enabledValues(i) = True Then
                     _hasFlaggedSlot = True
                 End If
             End If
